@@ -10,7 +10,7 @@ Public Class alteviaPrompts : Implements IPrompts, System.Collections.IEnumerabl
         mPrompts = New List(Of alteviaPrompt)
     End Sub
 
-    Public Function Count() As Integer
+    Public Function Count() As Integer Implements IPrompts.Count
         Return mPrompts.Count
     End Function
 

@@ -68,8 +68,8 @@ Public MustInherit Class alteviaSelector : Implements ITaxObjSelecter
     End Property
 
     Protected mCatalogRevisions As List(Of ICatalogRevision)
-    Public MustOverride Function SelectByEffectivityDate(ByVal ObjId As pbInterfaces2.pbTaxObjId, ByVal EffDate As Date) As pbInterfaces2.ITaxObject
-    Public MustOverride Function SelectByImplementationDate(ByVal ObjId As pbInterfaces2.pbTaxObjId, ByVal ImpDate As Date) As pbInterfaces2.ITaxObject
+    Public MustOverride Function SelectByEffectivityDate(ByVal ObjId As pbInterfaces2.pbTaxObjId, ByVal EffDate As Date) As pbInterfaces2.ITaxObject Implements ITaxObjSelecter.SelectByEffectivityDate
+    Public MustOverride Function SelectByImplementationDate(ByVal ObjId As pbInterfaces2.pbTaxObjId, ByVal ImpDate As Date) As pbInterfaces2.ITaxObject Implements ITaxObjSelecter.SelectByImplementationDate
 
     ''' <summary>
     ''' The enum is cast to Integer to match the dictionary's keys.

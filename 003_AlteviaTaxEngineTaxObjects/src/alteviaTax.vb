@@ -54,7 +54,7 @@ Public Class alteviaTax
             mSelectedStatus = value
         End Set
     End Property
-    Public Property WholeDollarRound() As Boolean
+    Public Property WholeDollarRound() As Boolean Implements ITax.WholeDollarRound
         Get
             Return mWholeDollarRound
         End Get
@@ -79,7 +79,7 @@ Public Class alteviaTax
             End If
         End Get
     End Property
-    Public Property OverRideRate() As Double
+    Public Property OverRideRate() As Double Implements ITax.OverRideRate
         Get
             Return mOverRideRate
         End Get
@@ -87,7 +87,7 @@ Public Class alteviaTax
             mOverRideRate = value
         End Set
     End Property
-    Public Property TaxableEarnings() As Double
+    Public Property TaxableEarnings() As Double Implements ITax.TaxableEarnings
         Get
             Return mTaxableEarnings
         End Get
@@ -97,7 +97,7 @@ Public Class alteviaTax
             mTaxableEarnings = Math.Round(value, 2, MidpointRounding.AwayFromZero)
         End Set
     End Property
-    Public Property YearToDateEarnings() As Double
+    Public Property YearToDateEarnings() As Double Implements ITax.YearToDateEarnings
         Get
             Return mYearToDateEarnings
         End Get
@@ -105,7 +105,7 @@ Public Class alteviaTax
             mYearToDateEarnings = Math.Round(value, 2, MidpointRounding.AwayFromZero)
         End Set
     End Property
-    Public Property Tax() As Double
+    Public Property Tax() As Double Implements ITax.Tax
         Get
             Return mTax
         End Get
@@ -113,7 +113,7 @@ Public Class alteviaTax
             mTax = Math.Round(value, 2, MidpointRounding.AwayFromZero)
         End Set
     End Property
-    Public Property AddedTax() As Double
+    Public Property AddedTax() As Double Implements ITax.AddedTax
         Get
             Return mAddedTax
         End Get
@@ -121,7 +121,7 @@ Public Class alteviaTax
             mAddedTax = Math.Round(value, 2, MidpointRounding.AwayFromZero)
         End Set
     End Property
-    Public Property AddedFlatTax() As Double
+    Public Property AddedFlatTax() As Double Implements ITax.AddedFlatTax
         Get
             Return mAddedFlatTax
         End Get
@@ -129,7 +129,7 @@ Public Class alteviaTax
             mAddedFlatTax = Math.Round(value, 2, MidpointRounding.AwayFromZero)
         End Set
     End Property
-    Public Property FlatRateExcludedEarnings() As Double
+    Public Property FlatRateExcludedEarnings() As Double Implements ITax.FlatRateExcludedEarnings
         Get
             Return mFlatRateExcludedEarnings
         End Get
@@ -137,7 +137,7 @@ Public Class alteviaTax
             mFlatRateExcludedEarnings = Math.Round(value, 2, MidpointRounding.AwayFromZero)
         End Set
     End Property
-    Public Property Locked() As Boolean
+    Public Property Locked() As Boolean Implements ITax.Locked
         Get
             Return mLocked
         End Get
@@ -145,7 +145,7 @@ Public Class alteviaTax
             mLocked = value
         End Set
     End Property
-    Public Property DescribeCalc() As Boolean
+    Public Property DescribeCalc() As Boolean Implements ITax.DescribeCalc
         Get
             Return mDescribeCalc
         End Get
@@ -156,7 +156,7 @@ Public Class alteviaTax
     ''' <summary>
     ''' SetValueSize must run first. Until then mPromptValues is Nothing and any get or set throws.
     ''' </summary>
-    Public Property PromptValues(ByVal Index As Integer) As Object
+    Public Property PromptValues(ByVal Index As Integer) As Object Implements ITax.PromptValues
         Get
             If Index < 0 OrElse Index >= mPromptValues.Length Then Throw New ArgumentException("Index out of bounds")
             Return mPromptValues(Index)
@@ -283,7 +283,7 @@ Public Class alteviaTax
             Return mSelectedDefinition.ViewTaxTables.ToArray
         End Get
     End Property
-    Public ReadOnly Property ViewTaxTable(ByVal Index As String) As String()
+    Public ReadOnly Property ViewTaxTable(ByVal Index As String) As String() Implements ITax.ViewTaxTable
         Get
             ' A Nothing index also equals "" here. It then falls back to the selected status, or
             ' to all tables if no status is set.
@@ -294,7 +294,7 @@ Public Class alteviaTax
                     Return ViewTaxTables
                 End If
             End If
-            Return mSelectedDefinition.Item(Index).ToArray
+            Return mSelectedDefinition.ViewTaxTable(Index).ToArray
         End Get
     End Property
 

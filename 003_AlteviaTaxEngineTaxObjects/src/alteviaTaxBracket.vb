@@ -53,7 +53,7 @@ Public Class alteviaTaxBracket
     ''' <param name="Amt"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function Calculate(ByVal Amt As Double) As Double
+    Public Function Calculate(ByVal Amt As Double) As Double Implements ITaxBracket.Calculate
         ' Amounts below the start return 0, not BaseTax, while an amount exactly at the start
         ' returns BaseTax.
         If Amt < mStartingAmt Then 'not taxable

@@ -108,7 +108,7 @@ Public Class alteviaTaxDefinition : Implements ITaxDefinition
     ''' <summary>
     ''' PreTaxRec must be set before this is called.
     ''' </summary>
-    Public Function RecognizePreTax(ByVal preTaxType As pbPreTaxType) As Boolean
+    Public Function RecognizePreTax(ByVal preTaxType As pbPreTaxType) As Boolean Implements ITaxDefinition.RecognizePreTax
         Return mPreTaxRec.Item(preTaxType)
     End Function
 

@@ -49,7 +49,7 @@ Public Class alteviaTaxDefinitions : Implements System.Collections.IEnumerable, 
         mDefinitions.Add(TaxDef.Name, TaxDef)
     End Sub
 
-    Public Function Count() As Integer
+    Public Function Count() As Integer Implements ITaxDefinitions.Count
         Return mDefinitions.Count
     End Function
 

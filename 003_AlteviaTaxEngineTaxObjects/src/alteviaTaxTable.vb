@@ -29,7 +29,7 @@ Public Class alteviaTaxTable
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property TaxTable() As String()
+    Public ReadOnly Property TaxTable() As String() Implements ITaxTable.TaxTable
         Get
             Dim s As New List(Of String)
             Dim desc As String = ""
@@ -118,10 +118,10 @@ Public Class alteviaTaxTable
         mTaxBrackets.Add(b)
         Return b
     End Function
-    Function Count() As Integer
+    Function Count() As Integer Implements ITaxTable.Count
         Return mTaxBrackets.Count
     End Function
-    Function GetEnumerator() As System.Collections.IEnumerator
+    Function GetEnumerator() As System.Collections.IEnumerator Implements ITaxTable.GetEnumerator
         Return mTaxBrackets.GetEnumerator
     End Function
 
@@ -138,7 +138,7 @@ Public Class alteviaTaxTable
             Return mName
         End Get
     End Property
-    Public Function Calculate(ByVal Amt As Double) As Double
+    Public Function Calculate(ByVal Amt As Double) As Double Implements ITaxTable.Calculate
         ' Zero and negative amounts return 0 without reading brackets. For example, with brackets
         ' (50000, 5000, 0.3), (10000, 1000, 0.1) and (0, 0, 0.05), an amount of 20000 picks the
         ' 10000 bracket: 1000 + 10000 × 0.1 = 2000.

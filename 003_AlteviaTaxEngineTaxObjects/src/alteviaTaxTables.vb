@@ -37,7 +37,7 @@ Public Class alteviaTaxTables
         mTaxTables.Add(Index, t)
         Return t
     End Function
-    Public ReadOnly Property ViewTaxTables() As String()
+    Public ReadOnly Property ViewTaxTables() As String() Implements ITaxTables.ViewTaxTables
         Get
             Dim s As New List(Of String)
             ' Tables follow dictionary enumeration order, and each one adds its own header and
@@ -48,7 +48,7 @@ Public Class alteviaTaxTables
             Return s.ToArray
         End Get
     End Property
-    Public ReadOnly Property ViewTaxTable(ByVal Index As String) As String()
+    Public ReadOnly Property ViewTaxTable(ByVal Index As String) As String() Implements ITaxTables.ViewTaxTable
         Get
             Dim s As New List(Of String)
             ' With no tables this returns an empty array. With any table present, an unknown key
@@ -60,7 +60,7 @@ Public Class alteviaTaxTables
             Return s.ToArray
         End Get
     End Property
-    Public ReadOnly Property RateForTopBracket() As Double
+    Public ReadOnly Property RateForTopBracket() As Double Implements ITaxTables.RateForTopBracket
         Get
             If Me.Count > 0 Then
                 ' This is the table at position 0 and its bracket 0, which is the highest bracket
@@ -74,7 +74,7 @@ Public Class alteviaTaxTables
 
         End Get
     End Property
-    Public ReadOnly Property RateForTopBracket(ByVal Index) As Double
+    Public ReadOnly Property RateForTopBracket(ByVal Index) As Double Implements ITaxTables.RateForTopBracket
         Get
             ' Index is untyped, so it may be a status key or a position, as in Item. It throws if
             ' nothing matches.
@@ -120,7 +120,7 @@ Public Class alteviaTaxTables
         End Get
     End Property
 
-    Public Function Count() As Integer
+    Public Function Count() As Integer Implements ITaxTables.Count
         Return mTaxTables.Count
     End Function
 

@@ -33,6 +33,11 @@ Public Enum pbError 'Numeric Error Values
     NoCatalogForRequestedYear
     AdjustmentNotFound
     CantConvertArgumentToBoolean
+    ' Other names the parts use for these members
+    InvalidAllowances = AllowancesOutOfRange
+    InvalidMaritalStatus = BadMaritalStatus
+    InvalidTaxRate = RateOutOfRange
+    MissingOrInvalidLicense = MissingOrInvalidLicenseFile
 End Enum
 #End Region
 
@@ -97,6 +102,10 @@ Public Enum pbTaxObjId  'US Jurisdiction indexes
     pbWI
     pbWY
     pbNoTaxObj      ' 53
+    ' Other names the parts use for these members
+    Arizona = pbAZ
+    Federal = pbFED
+    StateGeneric = pbNoTaxObj
 End Enum
 
 #End Region
@@ -135,6 +144,31 @@ Public Enum pbExclude
     StEmployer2
     StEmployer3
 
+    ' Other names the parts use for these members
+    c125 = Plan125
+    c401k = Plan401k
+    cFed = FedWh
+    cWH = StWh
+    Is125 = Plan125
+    Is401K = Plan401k
+    Is401KCatchUp = Plan401kCatchup
+    IsCalcDed1 = CalcDed1
+    IsCalcDed2 = CalcDed2
+    IsFedXMc = FedMC
+    IsFedXSs = FedSS
+    IsFedXWh = FedWh
+    IsHSA = PlanHsa
+    IsStateXOther1 = StLocal1
+    IsStateXOther2 = StLocal2
+    IsStateXOther3 = StLocal3
+    IsStateXOther4 = StLocal4
+    IsStateXWh = StWh
+    pbFederal_IncomeTax = FedWh
+    pbFederal_RefundableCreditType = FedUI
+    pbLocal_NonRefundableTaxCreditType = StLocal4
+    pbSILC = FedWh
+    pbState_Withholding = StWh
+    pbSUI = StWh
 End Enum
 
 #End Region
@@ -218,6 +252,19 @@ Public Enum pbPreTaxType
 
     PlanDP125
     PlanDPHSA
+    ' Other names the parts use for these members
+    c125Plan = Plan125
+    c401k = Plan401k
+    cDisabilityHSAPlan = PlanDPHSA
+    cDisabilityTaxtaxable125Plan = PlanDP125
+    cHSAPlan = PlanHSA
+    cStateUnemployment125Plan = PlanCU125
+    cStateUnemploymentHSAPlan = PlanCUHSA
+    cSupplementalState125Plan = PlanSSM125
+    cSupplementalStateHSAPlan = PlanSSMHSA
+    PreTaxLiving = PlanDPHSA
+    PreTaxMedical = Plan125
+    Section401K = Plan401k
 End Enum
 #End Region
 
@@ -229,6 +276,16 @@ Public Enum pbPromptSubType
   pbPreTaxAmount      ' 2
   pbPostTaxQuantity   ' 3
   pbPostTaxAmount     ' 4
+  ' Other names the parts use for these members
+  Dollars = pbPreTaxAmount
+  pbAllowanceAmount = pbPreTaxAmount
+  pbAllowanceCount = pbPreTaxQuantity
+  pbETC = pbPostTaxQuantity
+  pbLIFOCredit = pbPreTaxQuantity
+  pbpctCredit = pbPreTaxAmount
+  pbPersonalExemption = pbPostTaxAmount
+  pbRateCredit = pbPostTaxQuantity
+  pbUnitCredit = pbPostTaxAmount
 End Enum
 
 #End Region
@@ -246,6 +303,19 @@ Public Enum pbPromptType
   pbAmount  '7  ' Hspace   VerticalSpace   withHeader
   pbYesNo  '8  No Use one of the other radio button collections.
   pbUpDownNum ' 9
+  ' Other names the parts use for these members
+  Allowance = pbAllowance
+  pbAddedAmtPromptCode = pbAddedWh
+  pbCheckBox = pbYesNo
+  pbDropDown = pbPickListOther
+  pbMaritalStatus = pbMarital
+  pbMaritalStatusCode = pbMarital
+  pbOverRideRateCode = pbSuplemental
+  pbSelectDefPromptCode = pbRate
+  pbSelectStateTaxType = pbPickListOther
+  pbSelectTaxTable = pbPickLocality
+  pbSupRate = pbSuplemental
+  pbTextBox = pbRate
 End Enum
 
 #End Region
@@ -259,6 +329,9 @@ Public Enum pbPromptValueType
   pbInteger
   pbBoolean
   pbNumber
+  ' Other names the parts use for these members
+  pbAmount = pbDouble
+  pbPercent = pbRate
 End Enum
 
 #End Region
@@ -282,6 +355,9 @@ Public Enum pbRounding
     No = 0
     Recomended = 5
     Yes = 9
+    ' Other names the parts use for these members
+    NoCentsToWholeDollars = Recomended
+    UpCentToWholeDollars = Yes
 End Enum
 #End Region
 
@@ -300,6 +376,16 @@ Public Enum pbTaxRateType
   pbPercentOfFed = 7
   pbPercentOfState = 8
   pbFlatRateAnnualMin = 9
+  ' Other names the parts use for these members
+  pbAnnualOverOneBracket = pbFlatRateNonCumlativeMax
+  pbAnnualWithBaseTax = pbTaxWithMax
+  pbAnnualWithMinWage = pbFlatRateAnnualMin
+  pbBracketTax = pbStepRateTax
+  pbFlatRate = pbFlatRateTax
+  pbLocalTax7 = pbPercentOfState
+  pbMaxTaxFlat = pbFlatAmountTax
+  pbMaxTaxFlatMonthly = pbFlatAmountTaxAnnualized
+  pbStateAddonFederalTax = pbPercentOfFed
 End Enum
 
 #End Region
@@ -318,6 +404,14 @@ Public Enum pbTaxType
   'Non-Annualizing Taxes
   pbOtherEntityTax = 5
   pbLocalTax = 10
+  ' Other names the parts use for these members
+  EIC = pbAEIC
+  pbAEICRefund = pbAEIC
+  pbLocal = pbLocalTax
+  pbStateTax = pbWhTax
+  pbSUTA = pbOtherEntityTax
+  pbWH = pbWhTax
+  W2 = pbWhTax
 End Enum
 
 #End Region

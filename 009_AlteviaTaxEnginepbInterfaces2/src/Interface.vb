@@ -163,6 +163,7 @@ Public Interface ITax
   Property FlatRateExcludedEarnings() As Double
   Property Locked() As Boolean 'Not used for calculation just addditional data
   Property DescribeCalc() As Boolean
+  Property SelectedStatus() As String
   ''' <summary>
   ''' As the Default member, tax(i) reads or writes PromptValues(i). Values are untyped Object, so
   ''' callers convert them themselves.
@@ -175,6 +176,7 @@ Public Interface ITax
   ''' </summary>
   Function SelectDefinition(ByVal Index As Integer) As ITaxDefinition
   Function SelectDefinition(ByVal Name As String) As ITaxDefinition
+  Sub SetValueSize(ByVal Size As Integer)
 
 End Interface
 #End Region
@@ -434,7 +436,7 @@ Public Interface ITaxes
   <DispId(-4)> _
   Function GetEnumerator() As IEnumerator
   <DispId(0)> _
-  ReadOnly Property Item(ByVal Index As Integer) As ITax
+  Default ReadOnly Property Item(ByVal Index As Integer) As ITax
 
 End Interface
 
