@@ -12,7 +12,7 @@ Public Class alteviaPreTaxRecognizer : Implements IPreTaxRecognizer
 
     Private mRecognize() As Boolean
 
-    Public Sub New(ByVal TrueForCafeteria As Boolean)
+    Public Sub New(Optional ByVal TrueForCafeteria As Boolean = False)
         ReDim mRecognize(pbPreTaxType.PlanDPHSA)
         For i As Integer = 0 To mRecognize.Length - 1
             mRecognize(i) = TrueForCafeteria

@@ -36,18 +36,22 @@ Public Class alteviaPrompts : Implements IPrompts, System.Collections.IEnumerabl
         Return pt
     End Function
 
-    Public Function Item(ByVal Index As Integer) As alteviaPrompt
-        If Not mPrompts Is Nothing Then
-            If Index >= 0 AndAlso Index < mPrompts.Count Then
-                Return mPrompts(Index)
+    Default Public ReadOnly Property Item(ByVal Index As Integer) As alteviaPrompt
+        Get
+            If Not mPrompts Is Nothing Then
+                If Index >= 0 AndAlso Index < mPrompts.Count Then
+                    Return mPrompts(Index)
+                End If
             End If
-        End If
-        ' Out-of-range indexes throw rather than return Nothing, e.g. Item(3) on three prompts.
-        Throw New System.Exception(My.Resources.IndexBounds)
-    End Function
+            ' Out-of-range indexes throw rather than return Nothing, e.g. Item(3) on three prompts.
+            Throw New System.Exception(My.Resources.IndexBounds)
+        End Get
+    End Property
 
-    Private Function IPrompts_Item(ByVal Index As Integer) As IPrompt Implements IPrompts.Item
-        Return Item(Index)
-    End Function
+    Private ReadOnly Property IPrompts_Item(ByVal Index As Integer) As IPrompt Implements IPrompts.Item
+        Get
+            Return Item(Index)
+        End Get
+    End Property
 
 End Class

@@ -113,7 +113,7 @@ Public Class alteviaTaxTable
     ''' <summary>
     ''' Brackets are appended, not sorted, so add them from the highest starting amount down.
     ''' </summary>
-    Public Function Add(ByVal StartAmt As Double, ByVal BaseTax As Double, ByVal TaxRate As Double) As alteviaTaxBracket
+    Public Function Add(ByVal StartAmt As Double, ByVal BaseTax As Double, Optional ByVal TaxRate As Double = 0) As alteviaTaxBracket
         Dim b As New alteviaTaxBracket(StartAmt, BaseTax, TaxRate)
         mTaxBrackets.Add(b)
         Return b

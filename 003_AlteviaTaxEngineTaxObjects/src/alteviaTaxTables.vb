@@ -10,7 +10,7 @@ Public Class alteviaTaxTables
     ''' <param name="Index"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function Add(ByVal Index As String) As alteviaTaxTable
+    Public Function Add(Optional ByVal Index As String = "") As alteviaTaxTable
         Dim t As New alteviaTaxTable
         t.Index = Index
         ' Dictionary.Add throws on a duplicate or Nothing key, so each status can be added only

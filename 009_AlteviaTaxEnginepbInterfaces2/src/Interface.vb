@@ -380,7 +380,7 @@ Public Interface IPrompts
   <DispId(-4)> _
   Function GetEnumerator() As IEnumerator
   <DispId(0)> _
-  Function Item(ByVal Index As Integer) As IPrompt
+  Default ReadOnly Property Item(ByVal Index As Integer) As IPrompt
 End Interface
 #End Region
 
