@@ -156,7 +156,7 @@ Public Enum pbTaxObjId  'US Jurisdiction indexes
     IL = pbIL
     IL_Form_IL1040_1401 = pbIL
     Illinois = pbIL
-    IN = pbIN
+    [IN] = pbIN
     IN_Form_IT40_1401 = pbIN
     Indiana = pbIN
     Iowa = pbIA
@@ -181,7 +181,7 @@ Public Enum pbTaxObjId  'US Jurisdiction indexes
     MD = pbMD
     MD1202 = pbMD
     MD_Form_Mdtax_1401 = pbMD
-    ME = pbME
+    [ME] = pbME
     ME_Form_1040ME_1401 = pbME
     MI = pbMI
     MI_Form_MI_1040_1401 = pbMI
@@ -237,7 +237,7 @@ Public Enum pbTaxObjId  'US Jurisdiction indexes
     OK = pbOK
     OK_Form_511_1401 = pbOK
     Oklahoma = pbOK
-    OR = pbOR
+    [OR] = pbOR
     OR_Form_40_1402 = pbOR
     Oregon = pbOR
     PA = pbPA
