@@ -218,7 +218,7 @@ Partial Public Class TaxWrapper
 		Dim cs As String
 		Dim sb As New StringBuilder
 
-		cs = ErrCode.ToString
+		cs = CType(ErrCode, pbError).ToString
 		Dim Ch As Char
 		' Inserts a space before every uppercase character of the code's text form. Text with no
 		' uppercase characters comes back unchanged.

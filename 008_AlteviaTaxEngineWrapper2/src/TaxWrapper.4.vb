@@ -637,6 +637,29 @@ Partial Public Class TaxWrapper
       End If
     End Set
   End Property
+  ''' <summary>
+  ''' Sums the earnings and pre-tax plans, calculates the federal taxes and then the state's, and
+  ''' grosses up when a target net pay is locked and no gross-up is already running.
+  ''' </summary>
+  Public Sub Calculate()
+
+    mEarningsWrapper.Calculate()
+
+    mFedTaxObj.EarningsWrapper = mEarningsWrapper
+    mFedTaxObj.DescribeCalc = mDescribeCalc
+    mFedTaxObj.Calculate()
+
+    CalculateStateOnly()
+
+    If mNetPayLocked AndAlso Not mDoingGrossup Then
+      ' GrossUp calls back here on each pass and raises CalcCompleted when it ends.
+      GrossUp()
+    ElseIf Not mDoingGrossup Then
+      RaiseEvent CalcCompleted()
+    End If
+
+  End Sub
+
   Public Sub CalculateStateOnly()
 
     If Loading Then
@@ -648,6 +671,7 @@ Partial Public Class TaxWrapper
 			' The state object gets the current earnings and DescribeCalc before each calculation.
 			mStateTaxObj.EarningsWrapper = mEarningsWrapper
       mStateTaxObj.DescribeCalc = mDescribeCalc
+      CType(mStateTaxObj, alteviaTaxObject).FedTaxObj = CType(mFedTaxObj, alteviaTaxObject)
 
       mStateTaxObj.Calculate()
 
@@ -878,7 +902,7 @@ Partial Public Class TaxWrapper
 	Public ReadOnly Property PreTaxRetirementTotal() As Double
 		Get
       With mEarningsWrapper.mPreTaxPlans
-        Return .Item(pbPreTaxType.Section125) + .Item(pbPreTaxType.Section401K)
+        Return .PlanAmount(pbPreTaxType.Plan401kCatchUp) + .PlanAmount(pbPreTaxType.Section401K)
 			End With
 		End Get
 	End Property
@@ -891,7 +915,7 @@ Partial Public Class TaxWrapper
         ' Sums every enum value from PreTaxMedical to PreTaxLiving inclusive, so a value added
         ' between them is included.
         For I = pbPreTaxType.PreTaxMedical To pbPreTaxType.PreTaxLiving
-          ReturnVal += .Item(I)
+          ReturnVal += .PlanAmount(I)
         Next
 				Return ReturnVal
 			End With

@@ -228,7 +228,7 @@ Friend Class alteviaEarnings
         End Set
     End Property
     Private mStateFlatRateTax As Double
-    Friend Property ExcludedAmts(ByVal Index As Int32) As Double
+    Default Friend Property ExcludedAmts(ByVal Index As Int32) As Double
         Get
             Return mExcludedAmts(Index)
         End Get
@@ -474,7 +474,7 @@ Friend Class alteviaEarnings
         End Get
     End Property
 
-    Private ReadOnly Property ExcludedAmts1(ByVal ExcludedType As pbExclude) As Double Implements IEarnings.ExcludedAmts
+    Private ReadOnly Property ExcludedAmts1(ByVal ExcludedType As pbExclude) As Double Implements IEarnings.ExcludedAmt
         Get
             Return mExcludedAmts(CInt(ExcludedType))
         End Get

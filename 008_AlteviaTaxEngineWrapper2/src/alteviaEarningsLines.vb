@@ -201,7 +201,7 @@ Friend Class alteviaEarningsLine
     ''' <summary>
     ''' Only switches off the flat rates. mFedFlatRate and mStateFlatRate keep their values.
     ''' </summary>
-    Public Sub ResetFlags()
+    Public Sub ResetFlags() Implements pbInterfaces2.IEarningsLine.ResetFlags
         Me.mFedNonTaxable = False
         Me.mStateNonTaxable = False
         Me.mIsImputed = False
@@ -249,7 +249,7 @@ Friend Class alteviaEarningsLines
         Return Dictionary
     End Function
 
-    Function Count() As Integer   'This is for inetface IEarningsLines, not overriding base class KeyedCollection
+    Function Count() As Integer Implements pbInterfaces2.IEarningsLines.Count   'This is for inetface IEarningsLines, not overriding base class KeyedCollection
         Return MyBase.Count
     End Function
     Private Function GetEnumerator() As IEnumerator Implements pbInterfaces2.IEarningsLines.GetEnumerator

@@ -16,6 +16,7 @@ Partial Friend Class alteviaEarningsWrapper
     ''' </summary>
     Friend Names() As String
     Friend mEarnings As alteviaEarnings
+    Friend mPreTaxPlans As alteviaPreTaxPlans
     ''' <summary>
     ''' One slot per exclusion code, indices 0 to 10. Codes 11 and up are served by mEarnings
     ''' through the ExcludedAmts indexer.

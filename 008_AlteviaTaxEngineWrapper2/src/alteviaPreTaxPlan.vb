@@ -14,6 +14,7 @@ Partial Friend Class alteviaPreTaxPlan
     Friend mType As Altevia.TaxEngine.pbInterfaces2.pbPreTaxType
     Friend mAmt As Double
     Friend mYTDAmt As Double
+    Friend mParent As alteviaPreTaxPlans
     ''' <summary>
     ''' Parent must be set, because the FixedAmt, Rate and Type setters call it.
     ''' </summary>
@@ -71,6 +72,26 @@ Partial Friend Class alteviaPreTaxPlan
             mYTDAmt = Value
         End Set
     End Property
+    ''' <summary>
+    ''' Works out this period's contribution: the fixed amount, or else the rate times the
+    ''' earnings the plan type applies to. A 401(k) or catch-up contribution stops at what the
+    ''' year's limit leaves after the year-to-date contributions and the plans counted before it.
+    ''' The amount is added to the collection's total for the plan type.
+    ''' </summary>
+    Friend Sub Calculate()
+        If mFixedAmt <> 0 Then
+            mAmt = mFixedAmt
+        Else
+            mAmt = Math.Round(mRate * mParent.PlanEarnings(mType), 2, MidpointRounding.AwayFromZero)
+        End If
+        Select Case mType
+            Case pbPreTaxType.Plan401k
+                mAmt = Math.Min(mAmt, Math.Max(0, mParent.Plan401kContributionLimit - mParent.YTDPlan401kContribution - mParent(mType)))
+            Case pbPreTaxType.Plan401kCatchUp
+                mAmt = Math.Min(mAmt, Math.Max(0, mParent.Plan401kCatchUpContributionLimit - mParent.YTDPlan401kCatchUpContribution - mParent(mType)))
+        End Select
+        mParent(mType) += mAmt
+    End Sub
     Public Function Clone() As Object Implements System.ICloneable.Clone
         ' Shallow copy that keeps the same mParent. Whoever clones the parent collection has
         ' to re-point it.

@@ -1,7 +1,7 @@
 Option Compare Text
 
 Imports System.Runtime.InteropServices
-Imports Altevia.TaxEngine.TaxObjects2
+Imports Altevia.TaxEngine.TaxObjects
 Imports Altevia.TaxEngine.pbInterfaces2
 Imports bg = Altevia.TaxEngine.Wrapper2
 
@@ -66,25 +66,25 @@ Friend Class alteviaPreTaxPlans
     End Function
 
 
-    Friend ReadOnly Property Item(ByVal Index As Integer) As IPreTaxPlan
+    Friend ReadOnly Property Item(ByVal Index As Integer) As IPreTaxPlan Implements IPreTaxPlans.Item
         Get
             Return mPlans(Index)
         End Get
     End Property
 
-    Friend ReadOnly Property Plan401kCatchUpContributionLimit() As Double
+    Friend ReadOnly Property Plan401kCatchUpContributionLimit() As Double Implements IPreTaxPlans.Plan401kCatchUpContributionLimit
         Get
             Return mParent.Plan401kCatchUpContributionLimit
         End Get
     End Property
 
-    Friend ReadOnly Property Plan401kContributionLimit() As Double
+    Friend ReadOnly Property Plan401kContributionLimit() As Double Implements IPreTaxPlans.Plan401kContributionLimit
         Get
             Return mParent.Plan401kContributionLimit
         End Get
     End Property
 
-    Friend ReadOnly Property PlanAmount(ByVal PlanType As pbPreTaxType) As Double
+    Friend ReadOnly Property PlanAmount(ByVal PlanType As pbPreTaxType) As Double Implements IPreTaxPlans.PlanAmount
         Get
             Return mPlanAmounts(PlanType)
         End Get
@@ -94,14 +94,14 @@ Friend Class alteviaPreTaxPlans
     ''' The plan's rate and fixed amount are zeroed before it leaves the list, so a caller still
     ''' holding it sees zero amounts.
     ''' </summary>
-    Public Sub RemovePlan(ByVal Plan As IPreTaxPlan)
+    Public Sub RemovePlan(ByVal Plan As IPreTaxPlan) Implements IPreTaxPlans.RemovePlan
         If Plan.FixedAmt <> 0 Then Plan.FixedAmt = 0
         If Plan.Rate <> 0 Then Plan.Rate = 0
 
         mPlans.Remove(Plan)
     End Sub
 
-    Public Property YTDPlan401kCatchUpContribution As Double
+    Public Property YTDPlan401kCatchUpContribution As Double Implements IPreTaxPlans.YTDPlan401kCatchUpContribution
         Get
             Return mYTDPlan401kCatchUpContribution
         End Get
@@ -110,7 +110,7 @@ Friend Class alteviaPreTaxPlans
         End Set
     End Property
 
-    Public Property YTDPlan401kContribution As Double
+    Public Property YTDPlan401kContribution As Double Implements IPreTaxPlans.YTDPlan401kContribution
         Get
             Return mYTDPlan401kContribution
         End Get
@@ -172,7 +172,7 @@ Friend Class alteviaPreTaxPlans
 
 #Region " Private Variables "
     Private mPlans As List(Of alteviaPreTaxPlan)
-    Private mParent As bg.alteviaEmployee
+    Friend mParent As bg.alteviaEarningsWrapper
     ''' <summary>
     ''' Ten slots, indexed by pbPreTaxType. A type value above 9 throws IndexOutOfRangeException.
     ''' </summary>

@@ -318,6 +318,13 @@ Public Interface IEarningsWrapper
   Function GetFlatTax(ByVal ObjId As pbTaxObjId) As Double
   Function GetNonTaxableEarnings(ByVal ObjId As pbTaxObjId) As Double
   Function GetExcludedAmt(ByVal ObjId As pbTaxObjId, ByVal ExcludeCode As pbExclude) As Double
+  Property mFedTaxObj() As IFedTaxObj
+  Property mTotalEarnings() As Double
+  Property mFedNonTaxableEarnings() As Double
+  Property mStateNonTaxableEarnings() As Double
+  ReadOnly Property FedFlatRateExcluded() As Double
+  ReadOnly Property ImputedAmount() As Double
+  ReadOnly Property FedFlatRateTax() As Double
 End Interface
 
 #End Region

@@ -1,0 +1,55 @@
+Imports Altevia.TaxEngine.pbInterfaces2
+Imports Altevia.TaxEngine.Wrapper2
+
+''' <summary>
+''' Plays the host program: opens the engine for the year of the pay date in demo mode, enters one
+''' pay and prints the federal, state and local taxes and the net pay.
+''' </summary>
+Module Program
+    Function Main(ByVal args() As String) As Integer
+        If args.Length < 6 Then
+            Console.WriteLine("usage: Example STATE PERIOD AMOUNT DATE FEDSTATUS STATESTATUS [NETPAY] [--describe]")
+            Console.WriteLine("  PERIOD: " & String.Join(", ", [Enum].GetNames(GetType(pbPeriodWorked))))
+            Return 2
+        End If
+        Dim payDate As Date = Date.Parse(args(3), Globalization.CultureInfo.InvariantCulture)
+        Dim describe As Boolean = Array.IndexOf(args, "--describe") >= 0
+        Dim engine As New TaxWrapper(payDate.Year, 0, True)
+        AddHandler engine.ErrorOccured, Sub(code) Console.WriteLine("Error: " & engine.GetErrorDesc(code).Trim)
+
+        engine.EffectiveDate = payDate
+        engine.SelectState(args(0))
+        engine.PayPeriodMgr.Period = CType([Enum].Parse(GetType(pbPeriodWorked), args(1), True), pbPeriodWorked)
+        engine.FedMaritalStatus = args(4)
+        If engine.StHasWHTax Then engine.StMaritalStatus = args(5)
+        engine.Earnings.Add(Double.Parse(args(2), Globalization.CultureInfo.InvariantCulture))
+        If args.Length > 6 AndAlso args(6) <> "--describe" Then
+            engine.NetPay = Double.Parse(args(6), Globalization.CultureInfo.InvariantCulture)
+        End If
+        engine.DescribeCalc = describe
+        engine.Calculate()
+
+        Console.WriteLine("Catalog revision: " & engine.TaxCatalogRevision & If(engine.IsDemo, " (demo)", ""))
+        Console.WriteLine("Gross earnings: {0:N2}", engine.Earnings.TotalEarnings)
+        PrintTaxes(engine.FedTaxObj, describe)
+        PrintTaxes(engine.StateTaxObj, describe)
+        Console.WriteLine("Net pay: {0:N2}", engine.NetPay)
+        If describe Then
+            For Each line As String In engine.NetPayDesc
+                Console.WriteLine("  " & line)
+            Next
+        End If
+        Return 0
+    End Function
+
+    Private Sub PrintTaxes(ByVal taxObj As ITaxObject, ByVal describe As Boolean)
+        For Each tax As ITax In taxObj.EmployeeTaxes
+            Console.WriteLine("{0} {1}: {2:N2}", taxObj.TaxObjName, tax.TaxDescription.LongName, tax.Tax)
+            If describe AndAlso tax.CalcDesc IsNot Nothing Then
+                For Each line As String In tax.CalcDesc
+                    Console.WriteLine("  " & line)
+                Next
+            End If
+        Next
+    End Sub
+End Module
