@@ -123,3 +123,15 @@ Friend NotInheritable Class LicCheck
         Return True
     End Function
 End Class
+
+' Licence regions (bits of alteviaTaxObjInfo.Region), in the values the other catalogs'
+' LicCheck set for the same cases.
+Friend Enum GeoRegion
+    LocalWork = 1
+    LocalResidence = 2
+    PostalResidence = 4
+    PostalWork = 8
+    PrimaryResidence = 16
+    PrimaryWork = 32
+    Demo = 64
+End Enum

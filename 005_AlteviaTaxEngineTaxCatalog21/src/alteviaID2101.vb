@@ -33,6 +33,20 @@ Partial Public NotInheritable Class alteviaID2101
   ''' </summary>
   Private Const NRAWageAdjustment As Double = 864
 
+  Private Shared Sub Init()
+    mTaxObjId = pbInterfaces2.pbTaxObjId.pbID
+    mTaxObjName = "Idaho"
+    ' Revision 2021-B of Selector21: Idaho W/H tables from 7/1/2021.
+    mEffectiveDate = DateChange.ChangeDate("7-1-2021")
+    mImplementationDate = DateChange.ChangeDate("7-1-2021")
+    ' The top rate of both tables; also the definition's DeftRate and the Flat % default.
+    mDeftSupRate = 0.065
+    mBonusRate = 0.065
+    mBonusRateTip = ""
+    InitWH()
+    InitOtherTaxes()
+  End Sub
+
 #End Region 'Init Statements
 
 #Region " Taxes and Prompts "

@@ -32,6 +32,20 @@ Partial Public NotInheritable Class alteviaWV1601
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbWV
+        mTaxObjName = "West Virginia"
+        ' Revision 2016-A.3 (implemented 1/4/2016) brought these tables in; see Selector16.
+        mEffectiveDate = DateChange.ChangeDate("1-1-2016")
+        mImplementationDate = DateChange.ChangeDate("1-4-2016")
+        ' The top rate of both tables; also the definition's DeftRate and the Flat % default.
+        mDeftSupRate = 0.065
+        mBonusRate = 0.065
+        mBonusRateTip = ""
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         With mEmpTaxDecs
             Dim aTd As alteviaTaxTable
@@ -109,7 +123,7 @@ Partial Public NotInheritable Class alteviaWV1601
             dp = New alteviaPrompt
             With dp
                 .Desc = "Exemptions"
-                .Type = pbPromptType.NumberField
+                .Type = pbPromptType.pbAllowance
                 .SubType = pbPromptSubType.ExemptionsAndDependents
                 .ValueType = pbPromptValueType.D
                 .DeftValue = 0
@@ -141,7 +155,7 @@ Partial Public NotInheritable Class alteviaWV1601
             dp = New alteviaPrompt
             With dp
                 .Desc = "Added W/H"
-                .Type = pbPromptType.NumberField
+                .Type = pbPromptType.pbAddedWh
                 .ValueType = pbPromptValueType.N
                 .DeftValue = 0
             End With

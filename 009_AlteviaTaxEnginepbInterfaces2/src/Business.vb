@@ -110,6 +110,7 @@ Public Enum pbTaxObjId  'US Jurisdiction indexes
     AL_Form_40_1301 = pbAL
     Alabama = pbAL
     Alaska = pbAK
+    alteviaMD_28494 = pbMD
     alteviaTaxObjIA = pbIA
     alteviaTaxObjID = pbID
     AR = pbAR
@@ -438,10 +439,19 @@ Public Enum pbExclude
     StEmployer3
 
     ' Other names the parts use for these members
+    alteviaFedSSWg = StLocal1
+    alteviaNoCrossFut = StWh
+    aW2_Ins_PsChk = StWh
     c125 = Plan125
     c401k = Plan401k
     cFed = FedWh
+    City_Tax = StLocal1
+    CityTax = StLocal1
+    CountyIncomeTax = StLocal1
+    CountyTax = StLocal1
     cWH = StWh
+    DisImp = StLocal1
+    Exempt_All = StWh
     Is125 = Plan125
     Is401K = Plan401k
     Is401KCatchUp = Plan401kCatchup
@@ -456,12 +466,25 @@ Public Enum pbExclude
     IsStateXOther3 = StLocal3
     IsStateXOther4 = StLocal4
     IsStateXWh = StWh
+    NetPay = StWh
+    Paid_Family_Med_Leave = StLocal1
     pbFederal_IncomeTax = FedWh
     pbFederal_RefundableCreditType = FedUI
     pbLocal_NonRefundableTaxCreditType = StLocal4
     pbSILC = FedWh
     pbState_Withholding = StWh
     pbSUI = StWh
+    State_W_H = StWh
+    Tax = StWh
+    TdiImp = StLocal2
+    Unemployment = StLocal3
+    W01_11 = StWh
+    W02_13 = StLocal1
+    WH = StWh
+    WHtax = StWh
+    Withholding = StWh
+    WithholdingTaxes = StWh
+    WorkforceSolidFund = StLocal4
 End Enum
 
 #End Region
@@ -525,6 +548,9 @@ Public Enum pbPeriodWorked
     TwentySevenChecksPerYear
 
     Other 'unique number of periods
+    ' Other names the parts use for these members
+    aBiWeekly = BiWeekly
+    aWeekly = Weekly
 End Enum
 
 #End Region
@@ -546,18 +572,44 @@ Public Enum pbPreTaxType
     PlanDP125
     PlanDPHSA
     ' Other names the parts use for these members
+    _125 = Plan125
+    _401K = Plan401k
+    _414h = Plan401k
+    aCafPreTax = Plan125
+    aDCPreTax = Plan125
+    alteviaCafeteria = Plan125
+    alteviaSection125 = Plan125
+    aRegPreTax = Plan401k
+    aS125PreTax = Plan125
     c125Plan = Plan125
     c401k = Plan401k
     cDisabilityHSAPlan = PlanDPHSA
     cDisabilityTaxtaxable125Plan = PlanDP125
     cHSAPlan = PlanHSA
+    Code125 = Plan125
+    Code125_2 = PlanHSA
     cStateUnemployment125Plan = PlanCU125
     cStateUnemploymentHSAPlan = PlanCUHSA
     cSupplementalState125Plan = PlanSSM125
     cSupplementalStateHSAPlan = PlanSSMHSA
+    Fringe = Plan125
+    FSA_Medic = Plan125
+    Health = PlanHSA
+    HSA = PlanHSA
+    IncI = Plan401k
+    IncII = Plan401kCatchUp
+    IRC125 = Plan125
+    Medical = Plan125
+    Pretax125 = Plan125
+    Pretax401K = Plan401k
     PreTaxLiving = PlanDPHSA
     PreTaxMedical = Plan125
+    RothFringe = Plan401k
+    Sec125 = Plan401k
+    Sec401k = Plan125
+    Section125 = Plan125
     Section401K = Plan401k
+    Section401k_Traditional = Plan401k
 End Enum
 #End Region
 
@@ -570,7 +622,16 @@ Public Enum pbPromptSubType
   pbPostTaxQuantity   ' 3
   pbPostTaxAmount     ' 4
   ' Other names the parts use for these members
+  aHowManyQualifyingChildren = pbPreTaxQuantity
+  Allowance = pbPreTaxQuantity
+  AllowPct = pbPreTaxQuantity
+  alteviaNumberAllow = pbPreTaxQuantity
+  Check = pbPreTaxQuantity
   Dollars = pbPreTaxAmount
+  Exemptions = pbPreTaxQuantity
+  ExemptionsAndDependents = pbPreTaxQuantity
+  NoDollarSign_Or_Percent_Sign = pbPreTaxQuantity
+  Number = pbPreTaxQuantity
   pbAllowanceAmount = pbPreTaxAmount
   pbAllowanceCount = pbPreTaxQuantity
   pbETC = pbPostTaxQuantity
@@ -597,7 +658,35 @@ Public Enum pbPromptType
   pbYesNo  '8  No Use one of the other radio button collections.
   pbUpDownNum ' 9
   ' Other names the parts use for these members
+  AddAmount = pbAddedWh
+  aDollarBox = pbAddedWh
   Allowance = pbAllowance
+  alteviaAllow = pbAllowance
+  alteviaAmount = pbAddedWh
+  alteviaListSelect = pbMarital
+  alteviaNumber = pbSuplemental
+  alteviaSLR = pbRate
+  alteviaYesNo = pbYesNo
+  aNbrOf = pbAllowance
+  aPkLst = pbMarital
+  aTxtBox = pbSuplemental
+  CheckBox = pbYesNo
+  count = pbAllowance
+  CriteriaList = pbPickLocality
+  Currency = pbAddedWh
+  dropdown = pbMarital
+  FlatPercent = pbSuplemental
+  FlatTaxRate = pbSuplemental
+  FlatTaxWH = pbAddedWh
+  GenericList = pbMarital
+  List = pbMarital
+  money = pbAddedWh
+  Multiplier = pbAllowance
+  None = pbPickLocality
+  Number = pbAllowance
+  Numeric = pbAllowance
+  NumericData = pbAddedWh
+  Override = pbAddedWh
   pbAddedAmtPromptCode = pbAddedWh
   pbCheckBox = pbYesNo
   pbDropDown = pbPickListOther
@@ -609,6 +698,20 @@ Public Enum pbPromptType
   pbSelectTaxTable = pbPickLocality
   pbSupRate = pbSuplemental
   pbTextBox = pbRate
+  Percentage = pbSuplemental
+  Picklist = pbMarital
+  PickOne = pbMarital
+  PreTaxRec = pbPickLocality
+  Rate = pbSuplemental
+  SelectionAmount = pbSuplemental
+  SelectList = pbMarital
+  SingleChoice = pbMarital
+  TaxBasedOn = pbAmount
+  TaxDefPickList = pbPickLocality
+  TextData = pbSuplemental
+  User = pbPickLocality
+  WholeNumber = pbAllowance
+  YesOrNo = pbAllowance
 End Enum
 
 #End Region
@@ -623,8 +726,48 @@ Public Enum pbPromptValueType
   pbBoolean
   pbNumber
   ' Other names the parts use for these members
+  alteviaAllowanceAmt = pbInteger
+  alteviaBoolean = pbBoolean
+  alteviaCurrency = pbDouble
+  alteviaDouble = pbDouble
+  alteviaNumber = pbInteger
+  alteviaString = pbString
+  aPercent2 = pbRate
+  aSngLst = pbString
+  aWholeDollar = pbDouble
+  aWholeDollar_AssocValue = pbInteger
+  [Boolean] = pbBoolean
+  CodeOnly = pbString
+  Currency = pbDouble
+  D = pbDouble
+  [Decimal] = pbDouble
+  Decimal_Place = pbDouble
+  DolAmt = pbDouble
+  Dollars = pbDouble
+  DolSep = pbInteger
+  DoubleFraction = pbRate
+  Int = pbInteger
+  [Integer] = pbInteger
+  [Long] = pbInteger
+  MultiType = pbDouble
+  N = pbDouble
+  Numeric = pbDouble
+  NumericAmount = pbDouble
+  NumericCurrency = pbDouble
+  NumericDecimal4 = pbRate
+  NumericInteger = pbInteger
+  P = pbRate
   pbAmount = pbDouble
   pbPercent = pbRate
+  Percent = pbRate
+  PercentValue = pbRate
+  Rate = pbRate
+  [String] = pbString
+  StringValue = pbString
+  T = pbString
+  Text = pbString
+  Txt = pbString
+  Whole_Dollar = pbDouble
 End Enum
 
 #End Region
@@ -636,6 +779,25 @@ Public Enum pbPromptWhen
   pbHideWhenValue
   pbHideWhenNotValue
   pbNever
+  ' Other names the parts use for these members
+  aIfAvailable = pbHideWhenValue
+  AllOtherTax = pbHideWhenNotValue
+  AllWhen = pbHideWhenNotValue
+  alteviaHasNoValue = pbHideWhenValue
+  alteviaHasValue = pbHideWhenNotValue
+  aWhenever = pbHideWhenNotValue
+  DependsOnNotValue = pbHideWhenValue
+  DependsOnValue = pbHideWhenNotValue
+  DifferentTypeSelected = pbHideWhenValue
+  InputOptional = pbHideWhenValue
+  InputRequired = pbHideWhenNotValue
+  NonFinal = pbHideWhenValue
+  Other = pbHideWhenValue
+  PayEntryOnly = pbHideWhenNotValue
+  ProfileOnly = pbHideWhenValue
+  SameTypeSelected = pbHideWhenNotValue
+  TaxDependent = pbHideWhenNotValue
+  UserDependent = pbHideWhenValue
 End Enum
 
 #End Region
@@ -670,6 +832,24 @@ Public Enum pbTaxRateType
   pbPercentOfState = 8
   pbFlatRateAnnualMin = 9
   ' Other names the parts use for these members
+  aDol = pbFlatRateTax
+  alteviaPercentExcess = pbStepRateTax
+  aPct = pbStepRateTax
+  Bracket = pbStepRateTax
+  BracketTable = pbStepRateTax
+  Calculated = pbStepRateTax
+  Exact = pbFlatRateTax
+  F_of_Fed = pbFlatRateTax
+  F_of_S_per_Allow = pbFlatRateTax
+  Flat = pbFlatRateTax
+  FlatAmount = pbFlatAmountTax
+  FlatLocked = pbFlatRateTax
+  FlatPerCheck = pbFlatAmountTax
+  FlatPerCheckLimit = pbFlatAmountTaxAnnualized
+  Graduated = pbStepRateTax
+  GraduatedPercent = pbStepRateTax
+  MaxWageTable = pbTaxWithMax
+  Numeric = pbStepRateTax
   pbAnnualOverOneBracket = pbFlatRateNonCumlativeMax
   pbAnnualWithBaseTax = pbTaxWithMax
   pbAnnualWithMinWage = pbFlatRateAnnualMin
@@ -679,6 +859,9 @@ Public Enum pbTaxRateType
   pbMaxTaxFlat = pbFlatAmountTax
   pbMaxTaxFlatMonthly = pbFlatAmountTaxAnnualized
   pbStateAddonFederalTax = pbPercentOfFed
+  Percent = pbStepRateTax
+  PeriodicTbl = pbStepRateTax
+  Regular = pbStepRateTax
   TaxTable = pbTaxWithMax
 End Enum
 
@@ -699,13 +882,28 @@ Public Enum pbTaxType
   pbOtherEntityTax = 5
   pbLocalTax = 10
   ' Other names the parts use for these members
+  aEmpTax = pbWhTax
+  alteviaOtherTax = pbOtherEntityTax
+  alteviaWHTax = pbWhTax
+  CityIncome = pbLocalTax
+  CityReportingOnly = pbLocalTax
+  CountyIncomeTax = pbLocalTax
   EIC = pbAEIC
+  LocalTax = pbLocalTax
+  OtherTax = pbLocalTax
   pbAEICRefund = pbAEIC
   pbLocal = pbLocalTax
   pbStateTax = pbWhTax
   pbSUTA = pbOtherEntityTax
   pbWH = pbWhTax
+  PFML = pbOtherEntityTax
+  SDI = pbOtherEntityTax
+  SUT = pbWhTax
   W2 = pbWhTax
+  W_H = pbWhTax
+  WH = pbWhTax
+  Withholding = pbWhTax
+  WithholdingTax = pbWhTax
 End Enum
 
 #End Region

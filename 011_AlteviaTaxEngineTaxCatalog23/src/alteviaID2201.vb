@@ -47,6 +47,20 @@ Partial Public NotInheritable Class alteviaID2201
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbID
+        mTaxObjName = "Idaho"
+        ' Revision 2022-D.1 of Selector22 (implemented 9/21/2022): Idaho W/H changes for 2022.
+        mEffectiveDate = DateChange.ChangeDate("1-1-2022")
+        mImplementationDate = DateChange.ChangeDate("9-21-2022")
+        ' The top rate of both tables; also the definition's DeftRate and the Flat % default.
+        mDeftSupRate = 0.06
+        mBonusRate = 0.06
+        mBonusRateTip = ""
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     ''' <summary>
     ''' Withholding tax initialization
     ''' </summary>

@@ -47,6 +47,20 @@ Partial Public NotInheritable Class alteviaID2301
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbID
+        mTaxObjName = "Idaho"
+        ' Revision 2023-B.3 of Selector23 (implemented 5/18/2023): Idaho W/H formula for 2023.
+        mEffectiveDate = DateChange.ChangeDate("1-1-2023")
+        mImplementationDate = DateChange.ChangeDate("5-18-2023")
+        ' The top rate of both tables; also the definition's DeftRate and the Flat % default.
+        mDeftSupRate = 0.058
+        mBonusRate = 0.058
+        mBonusRateTip = ""
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     ''' <summary>
     ''' Withholding tax initialization
     ''' </summary>

@@ -945,5 +945,9 @@ Public NotInheritable Class alteviaMD2301
     Private Const mBaseWage As Double = 5000D
     Private Const mStdDedRate As Double = 0.15
     Private Const mLowIncomeExemption As Double = 12950.0
+    ' Prompt indexes of the withholding tax (employee tax 0): Status is 0, Exemptions 1.
+    Private Enum gCountyPromptValues
+        Exemptions = 1
+    End Enum
 #End Region
 End Class

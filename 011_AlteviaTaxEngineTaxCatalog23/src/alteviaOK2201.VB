@@ -70,7 +70,6 @@ Inherits alteviaTaxObject
         Dim wh As New alteviaTaxDescription
         With wh
             .ExcludeCode = pbExclude.WH
-            .SSOTaxCode = Nothing
             .ShortName = "W/H"
             mEmpTaxDecs.Add(wh)
 
@@ -100,12 +99,12 @@ Inherits alteviaTaxObject
             uip = New alteviaPrompt
             With uip
                 .Desc = "Exemptions"
-                .Type = pbPromptType.Amount
+                .Type = pbPromptType.pbAllowance
                 .SubType = pbPromptSubType.Exemptions
                 .ValueType = pbPromptValueType.NumericAmount
                 .DeftValue = 0
                 .AssocValue = mStdAllow
-                .PromptWhen = pbPromptWhen.SelectionChanged
+                .PromptWhen = pbPromptWhen.pbHideWhenValue
                 .DependentsOnPrompt = deptup
                 .DependentsOnValuesArray = New ArrayList(2)
                 .DependentsOnValuesArray.Add("X")
@@ -117,9 +116,9 @@ Inherits alteviaTaxObject
             With uip
                 .Desc = "Flat %"
                 .Type = pbPromptType.Rate
-                .ValueType = pbPromptValueType.NumericRate
+                .ValueType = pbPromptValueType.pbRate
                 .DeftValue = mDeftSupRate
-                .PromptWhen = pbPromptWhen.SelectionChanged
+                .PromptWhen = pbPromptWhen.pbHideWhenNotValue
                 .DependentsOnPrompt = deptup
                 .DependentsOnValuesArray = New ArrayList(1)
                 .DependentsOnValuesArray.Add("L")
@@ -129,8 +128,8 @@ Inherits alteviaTaxObject
             uip = New alteviaPrompt
             With uip
                 .Desc = "Added W/H"
-                .Type = pbPromptType.Amount
-                .ValueType = pbPromptValueType.NumericRate
+                .Type = pbPromptType.pbAddedWh
+                .ValueType = pbPromptValueType.pbDouble
                 .DeftValue = 0
             End With
             wh.UIPrompts.Add(uip)
