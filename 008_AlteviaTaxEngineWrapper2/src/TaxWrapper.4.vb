@@ -2233,7 +2233,7 @@ Partial Public Class TaxWrapper
 
   Public Property COOccPrivTax As String
     Get
-      Return StLocalTaxes.Item(0).SelectedDefinition.ToString
+      Return StLocalTaxes.Item(0).SelectedDefinition.Name
     End Get
     Set(Value As String)
 			' A failed selection is swallowed and the previous selection stays.

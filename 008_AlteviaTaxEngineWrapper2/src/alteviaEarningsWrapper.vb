@@ -42,7 +42,7 @@ Partial Friend Class alteviaEarningsWrapper
 
     Public Sub New()
         Plans = GetType(pbPreTaxType)
-        Names = System.Enum.GetNames(Plans)
+        Names = Array.ConvertAll(Plans.GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static), Function(f) f.Name)
         mPreTaxPlans = New alteviaPreTaxPlans
         mEarnings = New alteviaEarnings
         ' 11 slots (0 to 10), matching the Index < 11 split in ExcludedAmts.
@@ -62,7 +62,8 @@ Partial Friend Class alteviaEarningsWrapper
         'set array Names equal to name of flagged exclusions like "401(k) Plan" instead of c401k.
         Names(CInt(Altevia.TaxEngine.pbInterfaces2.pbPreTaxType.c125Plan)) = "125 Plan"
         ' Indexing Names by enum value only lines up if pbPreTaxType values run 0, 1, 2...
-        ' with no gaps, since GetNames lists the names sorted by value.
+        ' with no gaps, since the members are listed in declaration order, before the other
+        ' names that Business.vb gives them.
         Names(CInt(Altevia.TaxEngine.pbInterfaces2.pbPreTaxType.c401k)) = "401(k) Plan"
         Names(CInt(Altevia.TaxEngine.pbInterfaces2.pbPreTaxType.cHSAPlan)) = "HSA Plan"
         Names(CInt(Altevia.TaxEngine.pbInterfaces2.pbPreTaxType.cStateUnemploymentHSAPlan)) = "CU - HSA Plan"
