@@ -23,13 +23,26 @@ Public NotInheritable Class alteviaLA2501
     Shared Sub New()    ' used to initialize all the shared variables.
         Init()
     End Sub
+
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.LA
+        mTaxObjName = "Louisiana"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' Louisiana's 2025 flat rate of 3%. InitWH reads it for the one table row and the Flat %
+        ' prompt, so it is set first.
+        mDeftSupRate = 0.03
+        mBonusRate = mDeftSupRate
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     ''' <summary>
     ''' Withholding is a PercentGross tax whose only table row starts at 0, so all gross is taxed at
     ''' mDeftSupRate.
     ''' </summary>
     Private Shared Sub InitWH()
         Dim Td As New alteviaTaxDefinition
-        Td.TaxRateType = pbTaxRateType.alteviaPercentGross
+        Td.TaxRateType = pbTaxRateType.pbFlatRateTax
         Td.Name = "W/H"
         Td.ReqWholeDollarRound = False
         Td.DeftRate = mDeftSupRate

@@ -29,6 +29,21 @@ Public NotInheritable Class alteviaMA2501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.MA
+        mTaxObjName = "Massachusetts"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' 5%, the rate below the surtax row (54157.5 = 1083150 x 5%). InitWH reads it for that row
+        ' and the Flat % prompt, so it is set first.
+        mDeftSupRate = 0.05
+        mBonusRate = mDeftSupRate
+        ' OtherPreTaxCredit reads the federal FICA taxes.
+        mFedTaxAmtsNeeded = True
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         'Create Withholding tax
         Dim Td As New alteviaTaxDefinition
@@ -149,7 +164,7 @@ Public NotInheritable Class alteviaMA2501
 
         Td.Name = "PFML"
         Td.PreTaxRec = New alteviaPreTaxRecognizer(False)
-        Td.TaxRateType = pbTaxRateType.alteviaPercentGross
+        Td.TaxRateType = pbTaxRateType.pbTaxWithMax
         With Td.TaxTables.Add("PFML")
             ' The cap row's base of 810.06 is 176100 × 0.0046, the full levy at the SS wage base.
             ' With rate 0 above it the levy stops growing, so changing FedMaxSSWageAmt or

@@ -124,7 +124,7 @@ Public NotInheritable Class alteviaMD2501
 
 		Exemption = New alteviaPrompt()
 		Exemption.Desc = "Flat %"
-		Exemption.Type = pbPromptType.percent
+		Exemption.Type = pbPromptType.pbSuplemental
 		Exemption.ValueType = pbPromptValueType.PercentValue
 		' The default flat rate is the same 0.0575 as the top bracket rate.
 		Exemption.DeftValue = mDeftSupRate

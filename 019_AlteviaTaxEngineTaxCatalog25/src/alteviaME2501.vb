@@ -124,12 +124,12 @@ Public NotInheritable Class alteviaME2501
         'Exemptions
         pr = New alteviaPrompt()
         pr.Desc = "Exemptions"
-        pr.Type = pbPromptType.DataEntry
+        pr.Type = pbPromptType.pbAllowance
         pr.SubType = pbPromptSubType.NoDollarSign_Or_Percent_Sign
         pr.ValueType = pbPromptValueType.Decimal_Place
         pr.DeftValue = 0
         pr.AssocValue = mStdAllow
-        pr.PromptWhen = pbPromptWhen.After_Status
+        pr.PromptWhen = pbPromptWhen.pbHideWhenValue
         pr.DependentsOnPrompt = mStatus
         pr.DependentsOnValuesArray = New ArrayList(2)
         ' The Exemptions prompt depends on the Status choice and is tied to the X and L codes.
@@ -139,10 +139,10 @@ Public NotInheritable Class alteviaME2501
 
         pr = New alteviaPrompt()
         pr.Desc = "Flat %"
-        pr.Type = pbPromptType.PercentEntry
+        pr.Type = pbPromptType.pbSuplemental
         pr.ValueType = pbPromptValueType.Rate
         pr.DeftValue = mDeftSupRate
-        pr.PromptWhen = pbPromptWhen.After_Status
+        pr.PromptWhen = pbPromptWhen.pbHideWhenNotValue
         pr.DependentsOnPrompt = mStatus
         pr.DependentsOnValuesArray = New ArrayList(1)
         ' The Flat % prompt depends on the Status choice and is tied only to L.
@@ -152,7 +152,7 @@ Public NotInheritable Class alteviaME2501
 
         pr = New alteviaPrompt()
         pr.Desc = "Added W/H"
-        pr.Type = pbPromptType.DataEntry
+        pr.Type = pbPromptType.pbAddedWh
         pr.ValueType = pbPromptValueType.Whole_Dollar
         pr.DeftValue = 0
         MeTd.UIPrompts.Add(pr)
@@ -185,7 +185,7 @@ Public NotInheritable Class alteviaME2501
 
         pr = New alteviaPrompt()
         pr.Desc = "PFML %"
-        pr.Type = pbPromptType.PercentEntry
+        pr.Type = pbPromptType.pbRate
         pr.ValueType = pbPromptValueType.Rate
         pr.DeftValue = mPFMLRate
         MeTd.UIPrompts.Add(pr)

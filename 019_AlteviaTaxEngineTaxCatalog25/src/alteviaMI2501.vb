@@ -31,6 +31,19 @@ Partial Public NotInheritable Class alteviaMI2501
         '2025 parameters
         Init()
     End Sub
+
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.MI
+        mTaxObjName = "Michigan"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' Michigan's 2025 flat rate of 4.25%. InitWH reads it for the table N row and the Flat %
+        ' prompt, so it is set first.
+        mDeftSupRate = 0.0425
+        mBonusRate = mDeftSupRate
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     ''' <summary>
     ''' Builds the withholding description. It must be the first entry in mEmpTaxDecs, because
     ''' InitOtherTaxes takes its pre-tax recognizer from index 0 and the city calculation reads
@@ -81,7 +94,7 @@ Partial Public NotInheritable Class alteviaMI2501
         PP.ValueType = pbPromptValueType.Long
         PP.DeftValue = CLng(0)
         PP.AssocValue = mStdAllow
-        PP.PromptWhen = pbPromptWhen.DependOnPrompts
+        PP.PromptWhen = pbPromptWhen.pbHideWhenValue
         PP.DependentsOnPrompt = SP
         PP.DependentsOnValuesArray = New ArrayList(2)
         PP.DependentsOnValuesArray.Add("X")
@@ -91,10 +104,10 @@ Partial Public NotInheritable Class alteviaMI2501
         ' Flat % is tied to Status L only and defaults to the same rate as the N table.
         PP = New alteviaPrompt
         PP.Desc = "Flat %"
-        PP.Type = pbPromptType.TaxRate
+        PP.Type = pbPromptType.pbSuplemental
         PP.ValueType = pbPromptValueType.Percent
         PP.DeftValue = mDeftSupRate
-        PP.PromptWhen = pbPromptWhen.DependOnPrompts
+        PP.PromptWhen = pbPromptWhen.pbHideWhenNotValue
         PP.DependentsOnPrompt = SP
         PP.DependentsOnValuesArray = New ArrayList(1)
         PP.DependentsOnValuesArray.Add("L")
@@ -135,10 +148,10 @@ Partial Public NotInheritable Class alteviaMI2501
 
         PP = New alteviaPrompt
         PP.Desc = "City %"
-        PP.Type = pbPromptType.TaxRate
+        PP.Type = pbPromptType.pbRate
         PP.ValueType = pbPromptValueType.Percent
         PP.DeftValue = 0
-        PP.PromptWhen = pbPromptWhen.DependOnPrompts
+        PP.PromptWhen = pbPromptWhen.pbHideWhenNotValue
         PP.DependentsOnPrompt = SolePrompt
         PP.DependentsOnValuesArray = New ArrayList(1)
         PP.DependentsOnValuesArray.Add("<Other>")
@@ -151,7 +164,7 @@ Partial Public NotInheritable Class alteviaMI2501
         PP.Type = pbPromptType.TaxBasedOn
         PP.ValueType = pbPromptValueType.Currency
         PP.DeftValue = 600
-        PP.PromptWhen = pbPromptWhen.DependOnPrompts
+        PP.PromptWhen = pbPromptWhen.pbHideWhenNotValue
         PP.DependentsOnPrompt = SolePrompt
         PP.DependentsOnValuesArray = New ArrayList(1)
         PP.DependentsOnValuesArray.Add("<Other>")

@@ -95,7 +95,7 @@ Public NotInheritable Class alteviaMN2501
         PP.ValueType = pbPromptValueType.Long
         PP.DeftValue = CLng(0)
         PP.AssocValue = mStdAllow
-        PP.PromptWhen = pbPromptWhen.DependOnPrompts
+        PP.PromptWhen = pbPromptWhen.pbHideWhenValue
         PP.DependentsOnPrompt = SP
         PP.DependentsOnValuesArray = New ArrayList(2)
         PP.DependentsOnValuesArray.Add("X")
@@ -104,10 +104,10 @@ Public NotInheritable Class alteviaMN2501
 
         PP = New alteviaPrompt
         PP.Desc = "Flat %"
-        PP.Type = pbPromptType.TaxRate
+        PP.Type = pbPromptType.pbSuplemental
         PP.ValueType = pbPromptValueType.Percent
         PP.DeftValue = mDeftSupRate
-        PP.PromptWhen = pbPromptWhen.DependOnPrompts
+        PP.PromptWhen = pbPromptWhen.pbHideWhenNotValue
         PP.DependentsOnPrompt = SP
         PP.DependentsOnValuesArray = New ArrayList(1)
         PP.DependentsOnValuesArray.Add("L")

@@ -22,6 +22,22 @@ Partial Public NotInheritable Class alteviaMO2501
 		Init()
 	End Sub
 
+	Private Shared Sub Init()
+		mTaxObjId = pbTaxObjId.MO
+		mTaxObjName = "Missouri"
+		mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+		mImplementationDate = DateChange.ChangeDate("1-1-2025")
+		' The top bracket rate of table N.
+		mDeftSupRate = 0.047
+		mBonusRate = mDeftSupRate
+		mW4Name = "MO W-4"
+		mW4Link = "http://dor.mo.gov/forms/MO-W-4_2012.pdf"
+		mTaxGuideLink = "http://dor.mo.gov/forms/4282_2012.pdf"
+		mTaxGuideName = "Employer's Tax Guide"
+		InitWH()
+		InitOtherTaxes()
+	End Sub
+
 	''' <summary>
 	''' Builds the single W/H description. It must be the first item added to mEmpTaxDecs,
 	''' because InitOtherTaxes reads the pre-tax recognizer from index 0.
@@ -35,7 +51,7 @@ Partial Public NotInheritable Class alteviaMO2501
 
 		Dim TaxDef As alteviaTaxDefinition
 		TaxDef = New alteviaTaxDefinition
-		TaxDef.TaxRateType = pbTaxRateType.Flat
+		TaxDef.TaxRateType = pbTaxRateType.pbStepRateTax
 		TaxDef.Name = "W/H"
 		TaxDef.ReqWholeDollarRound = True
 		' mDeftSupRate must already be set when this runs. A shared Double left unset is 0,
@@ -81,7 +97,7 @@ Partial Public NotInheritable Class alteviaMO2501
 		Prompt2 = New alteviaPrompt
 		Prompt2.PickList = PickList
 		Prompt2.Desc = "Status"
-		Prompt2.Type = pbPromptType.Selection
+		Prompt2.Type = pbPromptType.pbMarital
 		Prompt2.ValueType = pbPromptValueType.Text
 		' Must be one of the status codes above.
 		Prompt2.DeftValue = "M1"
@@ -103,7 +119,7 @@ Partial Public NotInheritable Class alteviaMO2501
 		Prompt = New alteviaPrompt
 		Prompt.Desc = "Added W/H"
 		Prompt.Type = pbPromptType.AddAmount
-		Prompt.ValueType = pbPromptValueType.Numeric
+		Prompt.ValueType = pbPromptValueType.pbDouble
 		Prompt.DeftValue = 0
 		TaxDesc.UIPrompts.Add(Prompt)
 	End Sub

@@ -20,6 +20,18 @@ Partial Public NotInheritable Class alteviaMS2501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.MS
+        mTaxObjName = "Mississippi"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' The top bracket rate of table N.
+        mDeftSupRate = 0.044
+        mBonusRate = mDeftSupRate
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     ''' <summary>
     ''' Builds the single W/H description with one bracket table, N, which every status with a
     ''' table uses.
@@ -33,7 +45,7 @@ Partial Public NotInheritable Class alteviaMS2501
 
         Dim TaxDef As alteviaTaxDefinition
         TaxDef = New alteviaTaxDefinition
-        TaxDef.TaxRateType = pbTaxRateType.Flat
+        TaxDef.TaxRateType = pbTaxRateType.pbStepRateTax
         TaxDef.Name = "W/H"
         TaxDef.ReqWholeDollarRound = True
         ' mDeftSupRate must be set before this runs, since an unset shared Double is 0.
@@ -70,7 +82,7 @@ Partial Public NotInheritable Class alteviaMS2501
         Prompt2 = New alteviaPrompt
         Prompt2.PickList = PickList
         Prompt2.Desc = "Status"
-        Prompt2.Type = pbPromptType.Selection
+        Prompt2.Type = pbPromptType.pbMarital
         Prompt2.ValueType = pbPromptValueType.Text
         ' Must be one of the status codes above.
         Prompt2.DeftValue = "M2"
@@ -78,9 +90,9 @@ Partial Public NotInheritable Class alteviaMS2501
 
         Prompt = New alteviaPrompt
         Prompt.Desc = "Exempt Amount"
-        Prompt.Type = pbPromptType.Selection
-        Prompt.SubType = pbPromptSubType.Exemptions
-        Prompt.ValueType = pbPromptValueType.Numeric
+        Prompt.Type = pbPromptType.pbAllowance
+        Prompt.SubType = pbPromptSubType.pbPreTaxAmount
+        Prompt.ValueType = pbPromptValueType.pbDouble
         Prompt.AssocValue = 0
         ' Hidden when Status is X or L, since neither status carries an amount or table.
         Prompt.PromptWhen = pbPromptWhen.DifferentTypeSelected
@@ -105,7 +117,7 @@ Partial Public NotInheritable Class alteviaMS2501
         Prompt = New alteviaPrompt
         Prompt.Desc = "Added W/H"
         Prompt.Type = pbPromptType.AddAmount
-        Prompt.ValueType = pbPromptValueType.Numeric
+        Prompt.ValueType = pbPromptValueType.pbDouble
         Prompt.DeftValue = 0
         TaxDesc.UIPrompts.Add(Prompt)
     End Sub

@@ -19,6 +19,18 @@ Partial Public NotInheritable Class alteviaMT2501
 		Init()
 	End Sub
 
+	Private Shared Sub Init()
+		mTaxObjId = pbTaxObjId.MT
+		mTaxObjName = "Montana"
+		mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+		mImplementationDate = DateChange.ChangeDate("1-1-2025")
+		' The top bracket rate of the S, M and H tables.
+		mDeftSupRate = 0.059
+		mBonusRate = mDeftSupRate
+		InitWH()
+		InitOtherTaxes()
+	End Sub
+
 	Private Shared Sub InitWH()
 
 		Dim Prompt, Prompt2 As alteviaPrompt
@@ -28,7 +40,7 @@ Partial Public NotInheritable Class alteviaMT2501
 
 		Dim TaxDef As alteviaTaxDefinition
 		TaxDef = New alteviaTaxDefinition
-		TaxDef.TaxRateType = pbTaxRateType.Flat
+		TaxDef.TaxRateType = pbTaxRateType.pbStepRateTax
 		TaxDef.Name = "W/H"
 		TaxDef.ReqWholeDollarRound = True
 		' mDeftSupRate must be set before this runs, or the default rate and the Flat % prompt
@@ -81,7 +93,7 @@ Partial Public NotInheritable Class alteviaMT2501
 		Prompt2 = New alteviaPrompt
 		Prompt2.PickList = PickList
 		Prompt2.Desc = "Status"
-		Prompt2.Type = pbPromptType.Selection
+		Prompt2.Type = pbPromptType.pbMarital
 		Prompt2.ValueType = pbPromptValueType.Text
 		' Keep this and the demo status set in the constructor on a code listed above.
 		Prompt2.DeftValue = "M"
@@ -89,7 +101,7 @@ Partial Public NotInheritable Class alteviaMT2501
 
 		Prompt = New alteviaPrompt
 		Prompt.Desc = "Exemptions"
-		Prompt.Type = pbPromptType.Selection
+		Prompt.Type = pbPromptType.pbAllowance
 		Prompt.SubType = pbPromptSubType.AllowPct
 		Prompt.ValueType = pbPromptValueType.Integer
 		Prompt.DeftValue = 0
@@ -116,7 +128,7 @@ Partial Public NotInheritable Class alteviaMT2501
 		Prompt = New alteviaPrompt
 		Prompt.Desc = "Added W/H"
 		Prompt.Type = pbPromptType.AddAmount
-		Prompt.ValueType = pbPromptValueType.Numeric
+		Prompt.ValueType = pbPromptValueType.pbDouble
 		Prompt.DeftValue = 0
 		TaxDesc.UIPrompts.Add(Prompt)
 

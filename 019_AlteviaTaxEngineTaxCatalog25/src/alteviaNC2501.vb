@@ -24,6 +24,19 @@ Partial Public NotInheritable Class alteviaNC2501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.NC
+        mTaxObjName = "North Carolina"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' North Carolina's 2025 flat rate of 4.25%. InitWH reads it for the one bracket and the
+        ' Flat % prompt, so it is set first.
+        mDeftSupRate = 0.0425
+        mBonusRate = mDeftSupRate
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
 
         Dim Prompt, Prompt2 As alteviaPrompt
@@ -69,7 +82,7 @@ Partial Public NotInheritable Class alteviaNC2501
         Prompt2 = New alteviaPrompt
         Prompt2.PickList = PickList
         Prompt2.Desc = "Status"
-        Prompt2.Type = pbPromptType.Selection
+        Prompt2.Type = pbPromptType.pbMarital
         Prompt2.ValueType = pbPromptValueType.Text
         ' Must be one of the status codes above.
         Prompt2.DeftValue = "M"
@@ -77,7 +90,7 @@ Partial Public NotInheritable Class alteviaNC2501
 
         Prompt = New alteviaPrompt
         Prompt.Desc = "Exemptions"
-        Prompt.Type = pbPromptType.Selection
+        Prompt.Type = pbPromptType.pbAllowance
         Prompt.SubType = pbPromptSubType.AllowPct
         Prompt.ValueType = pbPromptValueType.Integer
         Prompt.DeftValue = 0
@@ -107,7 +120,7 @@ Partial Public NotInheritable Class alteviaNC2501
         Prompt = New alteviaPrompt
         Prompt.Desc = "Added W/H"
         Prompt.Type = pbPromptType.AddAmount
-        Prompt.ValueType = pbPromptValueType.Numeric
+        Prompt.ValueType = pbPromptValueType.pbDouble
         Prompt.DeftValue = 0
         TaxDesc.UIPrompts.Add(Prompt)
 

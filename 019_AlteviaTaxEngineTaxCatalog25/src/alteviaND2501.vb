@@ -52,6 +52,20 @@ Partial Public NotInheritable Class alteviaND2501
       Init()
    End Sub
 
+   Private Shared Sub Init()
+      mTaxObjId = pbInterfaces2.pbTaxObjId.ND
+      mTaxObjName = "North Dakota"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+      mImplementationDate = DateChange.ChangeDate("1-1-2025")
+      ' The top bracket rate of the S, M and H tables.
+      mDeftSupRate = 0.025
+      mBonusRate = mDeftSupRate
+      mTaxGuideLink = "http://www.nd.gov/tax/indwithhold/pubs/withholdingbooklet2012.pdf"
+      mTaxGuideName = "Rates & Instructions"
+      InitWH()
+      InitOtherTaxes()
+   End Sub
+
    ''' <summary>
    ''' Builds three bracket tables, 'S', 'M' and 'H'. This class has no allowance prompt, so the
    ''' prompts are only Status, Flat % and Added W/H.
@@ -64,7 +78,7 @@ Partial Public NotInheritable Class alteviaND2501
 
       'Withholding Tax----------------------------------
       Dim wh As New alteviaTaxDefinition
-      wh.TaxRateType = pbInterfaces2.pbTaxRateType.Flat
+      wh.TaxRateType = pbInterfaces2.pbTaxRateType.pbStepRateTax
       wh.Name = "W/H"
       wh.ReqWholeDollarRound = False
       wh.DeftRate = mDeftSupRate

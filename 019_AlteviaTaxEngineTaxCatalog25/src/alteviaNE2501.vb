@@ -56,6 +56,18 @@ Partial Public NotInheritable Class alteviaNE2501
       Init()
    End Sub
 
+   Private Shared Sub Init()
+      mTaxObjId = pbInterfaces2.pbTaxObjId.NE
+      mTaxObjName = "Nebraska"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+      mImplementationDate = DateChange.ChangeDate("1-1-2025")
+      ' The top bracket rate of the S and M tables.
+      mDeftSupRate = 0.0537
+      mBonusRate = mDeftSupRate
+      InitWH()
+      InitOtherTaxes()
+   End Sub
+
    ''' <summary>
    ''' Builds the one withholding description: a flat-type definition with 'S' and 'M' bracket
    ''' tables. The prompts follow in the order Status, Exemptions, Flat %, Added W/H.
@@ -68,7 +80,7 @@ Partial Public NotInheritable Class alteviaNE2501
 
       'Withholding Tax----------------------------------
       Dim wh As New alteviaTaxDefinition
-      wh.TaxRateType = pbInterfaces2.pbTaxRateType.Flat
+      wh.TaxRateType = pbInterfaces2.pbTaxRateType.pbStepRateTax
       wh.Name = "W/H"
       wh.ReqWholeDollarRound = False
       wh.DeftRate = mDeftSupRate
@@ -317,6 +329,20 @@ Partial Public NotInheritable Class alteviaND2509
       Init()
    End Sub
 
+   Private Shared Sub Init()
+      mTaxObjId = pbInterfaces2.pbTaxObjId.ND
+      mTaxObjName = "North Dakota"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+      mImplementationDate = DateChange.ChangeDate("1-1-2025")
+      ' The top bracket rate of the S and M tables.
+      mDeftSupRate = 0.025
+      mBonusRate = mDeftSupRate
+      mTaxGuideLink = "http://www.nd.gov/tax/indwithhold/pubs/withholdingbooklet2012.pdf"
+      mTaxGuideName = "Rates & Instructions"
+      InitWH()
+      InitOtherTaxes()
+   End Sub
+
    Private Shared Sub InitWH()
       Dim Prompt As alteviaPrompt
       Dim StatusPrompt As alteviaPrompt
@@ -325,7 +351,7 @@ Partial Public NotInheritable Class alteviaND2509
 
       'Withholding Tax----------------------------------
       Dim wh As New alteviaTaxDefinition
-      wh.TaxRateType = pbInterfaces2.pbTaxRateType.Flat
+      wh.TaxRateType = pbInterfaces2.pbTaxRateType.pbStepRateTax
       wh.Name = "W/H"
       wh.ReqWholeDollarRound = False
       wh.DeftRate = mDeftSupRate

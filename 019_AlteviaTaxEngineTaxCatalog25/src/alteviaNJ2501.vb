@@ -67,6 +67,18 @@ Partial Public NotInheritable Class alteviaNJ2501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.NJ
+        mTaxObjName = "New Jersey"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' The top bracket rate of tables A to E.
+        mDeftSupRate = 0.118
+        mBonusRate = mDeftSupRate
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
 #Region " Tax Definations "
     ' Defines the Withholding and Additional Withholding Tax tables and brackets
     Private Shared Sub InitWH()
@@ -240,7 +252,7 @@ Partial Public NotInheritable Class alteviaNJ2501
         Dim pb As alteviaPrompt
         pb = New alteviaPrompt
         pb.Desc = "SDI%"
-        pb.Type = pbPromptType.Percent
+        pb.Type = pbPromptType.pbRate
         pb.ValueType = pbPromptValueType.DoubleFraction
         pb.DeftValue = mSdiRate
         td2.UIPrompts.Add(pb)
@@ -271,7 +283,7 @@ Partial Public NotInheritable Class alteviaNJ2501
 
         pb = New alteviaPrompt
         pb.Desc = "Famly Leave%"
-        pb.Type = pbPromptType.Percent
+        pb.Type = pbPromptType.pbRate
         pb.ValueType = pbPromptValueType.DoubleFraction
         pb.DeftValue = mFLRate
         td2.UIPrompts.Add(pb)
@@ -299,7 +311,7 @@ Partial Public NotInheritable Class alteviaNJ2501
 
         pb = New alteviaPrompt
         pb.Desc = "UI Rate(%)"
-        pb.Type = pbPromptType.Percent
+        pb.Type = pbPromptType.pbRate
         pb.ValueType = pbPromptValueType.DoubleFraction
         pb.DeftValue = mUiRate
         td2.UIPrompts.Add(pb)
@@ -328,7 +340,7 @@ Partial Public NotInheritable Class alteviaNJ2501
 
         pb = New alteviaPrompt
         pb.Desc = "WFD/SWF%"
-        pb.Type = pbPromptType.Percent
+        pb.Type = pbPromptType.pbRate
         pb.ValueType = pbPromptValueType.DoubleFraction
         pb.DeftValue = mWFDRate
         td2.UIPrompts.Add(pb)
