@@ -45,6 +45,21 @@ Partial Public NotInheritable Class alteviaAL2101
     Shared Sub New()
         Init()
     End Sub
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.AL
+        mTaxObjName = "Alabama"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2021")
+        mImplementationDate = DateChange.ChangeDate("1-1-2021")
+        ' The top bracket rate. InitWH copies it into DeftRate and the Flat % default, so it is
+        ' set first.
+        mDeftSupRate = 0.05
+        mBonusRate = 0.05
+        ' The W/H subtracts the federal withholding (OtherPreTaxCredit).
+        mFedTaxAmtsNeeded = True
+        ' InitWH first, so W/H is item 0 of mEmpTaxDecs and the licence fee follows it.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     '*******************************************************************
     '***   Employer Tax Block
     '*******************************************************************
@@ -97,8 +112,8 @@ Partial Public NotInheritable Class alteviaAL2101
         pmt1.PickList = pl
         pmt1.Desc = "Status"
         pmt1.DeftValue = "M2"
-        pmt1.Type = pbPromptType.Pick1List
-        pmt1.ValueType = pbPromptValueType.AssociatedValue
+        pmt1.Type = pbPromptType.pbMarital
+        pmt1.ValueType = pbPromptValueType.pbString
         ' Status must stay the first prompt and Dependents the second, because
         ' PreTaxAllowances reads the dependent count from PromptValues(1).
         td.UIPrompts.Add(pmt1)
@@ -107,10 +122,10 @@ Partial Public NotInheritable Class alteviaAL2101
         pmt2.Desc = "Dependents"
         pmt2.Type = pbPromptType.Integer
         pmt2.SubType = pbPromptSubType.Dependents
-        pmt2.ValueType = pbPromptValueType.NoValue
+        pmt2.ValueType = pbPromptValueType.pbInteger
         ' This is 500, the middle dependent tier used in PreTaxAllowances.
         pmt2.AssocValue = mStdAllow
-        pmt2.PromptWhen = pbPromptWhen.DependentsOn
+        pmt2.PromptWhen = pbPromptWhen.pbHideWhenValue
         pmt2.DependentsOnPrompt = pmt1
         pmt2.DependentsOnValuesArray = New ArrayList(2)
         pmt2.DependentsOnValuesArray.Add("X")
@@ -122,7 +137,7 @@ Partial Public NotInheritable Class alteviaAL2101
         pmt2.Type = pbPromptType.PercentFlat
         pmt2.ValueType = pbPromptValueType.DollarOrDecimal
         pmt2.DeftValue = mDeftSupRate
-        pmt2.PromptWhen = pbPromptWhen.DependentsOn
+        pmt2.PromptWhen = pbPromptWhen.pbHideWhenNotValue
         pmt2.DependentsOnPrompt = pmt1
         pmt2.DependentsOnValuesArray = New ArrayList(1)
         pmt2.DependentsOnValuesArray.Add("L")
@@ -131,7 +146,7 @@ Partial Public NotInheritable Class alteviaAL2101
         pmt2 = New alteviaPrompt 'Always comes last
         pmt2.Desc = "Added W/H"
         pmt2.Type = pbPromptType.Dollar
-        pmt2.ValueType = pbPromptValueType.AssociatedValue
+        pmt2.ValueType = pbPromptValueType.pbDouble
         pmt2.DeftValue = CInt(0)
         td.UIPrompts.Add(pmt2)
     End Sub
@@ -152,8 +167,8 @@ Partial Public NotInheritable Class alteviaAL2101
         pmt1 = New alteviaPrompt
         With pmt1
             .Desc = td.ShortName
-            .Type = pbPromptType.Pick1List
-            .ValueType = pbPromptValueType.NoValue
+            .Type = pbPromptType.pbPickLocality
+            .ValueType = pbPromptValueType.pbString
             ' This default must match the "<Other>" definition name below.
             .DeftValue = "<Other>"
         End With
@@ -166,7 +181,7 @@ Partial Public NotInheritable Class alteviaAL2101
             .Type = pbPromptType.PercentFlat
             .ValueType = pbPromptValueType.DollarOrDecimal
             .DeftValue = CDbl(0)
-            .PromptWhen = pbPromptWhen.DependentsOn
+            .PromptWhen = pbPromptWhen.pbHideWhenNotValue
             .DependentsOnPrompt = pmt1
             .DependentsOnValuesArray = New ArrayList(1)
             .DependentsOnValuesArray.Add("<Other>")

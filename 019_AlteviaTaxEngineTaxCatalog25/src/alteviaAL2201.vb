@@ -14,6 +14,24 @@ Partial Public NotInheritable Class alteviaAL2201
    Shared Sub New()
       Init()
    End Sub
+
+   ''' <summary>
+   ''' Sets the shared identity, dates and rates, then builds W/H (item 0) and the licence fee.
+   ''' </summary>
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.AL
+      mTaxObjName = "Alabama"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2022")
+      mImplementationDate = DateChange.ChangeDate("1-1-2022")
+      ' The top bracket rate. InitWH copies it into DeftRate and the Flat % default, so it is set
+      ' first.
+      mDeftSupRate = 0.05
+      mBonusRate = 0.05
+      ' The W/H subtracts the federal withholding (OtherPreTaxCredit).
+      mFedTaxAmtsNeeded = True
+      InitWH()
+      InitOtherTaxes()
+   End Sub
 #End Region
 
 #Region " Private Shared "
@@ -124,7 +142,7 @@ Partial Public NotInheritable Class alteviaAL2201
       Prompt2.SubType = pbPromptSubType.Count
       Prompt2.ValueType = pbPromptValueType.Numeric
       Prompt2.AssocValue = mStdAllow
-      Prompt2.PromptWhen = pbPromptWhen.Conditional
+      Prompt2.PromptWhen = pbPromptWhen.pbHideWhenValue
       Prompt2.DependentsOnPrompt = Prompt1
       Prompt2.DependentsOnValuesArray = New System.Collections.ArrayList(2)
       Prompt2.DependentsOnValuesArray.Add("X")
@@ -137,7 +155,7 @@ Partial Public NotInheritable Class alteviaAL2201
       Prompt2.Type = pbPromptType.Rate
       Prompt2.ValueType = pbPromptValueType.Rate
       Prompt2.DeftValue = mDeftSupRate
-      Prompt2.PromptWhen = pbPromptWhen.Conditional
+      Prompt2.PromptWhen = pbPromptWhen.pbHideWhenNotValue
       Prompt2.DependentsOnPrompt = Prompt1
       Prompt2.DependentsOnValuesArray = New System.Collections.ArrayList(1)
       Prompt2.DependentsOnValuesArray.Add("L")
@@ -179,7 +197,7 @@ Partial Public NotInheritable Class alteviaAL2201
       ' pick list.
       AddFixAmtPrompt = PickListPrompt
       PickListPrompt.Desc = LicFeeDesc.ShortName
-      PickListPrompt.Type = pbPromptType.PickList
+      PickListPrompt.Type = pbPromptType.pbPickLocality
       PickListPrompt.ValueType = pbPromptValueType.String
       PickListPrompt.DeftValue = "<Other>"
       LicFeeDesc.UIPrompts.Add(PickListPrompt)
@@ -193,7 +211,7 @@ Partial Public NotInheritable Class alteviaAL2201
          .Type = pbPromptType.OptAmt
          .ValueType = pbPromptValueType.Rate
          .DeftValue = 0R
-         .PromptWhen = pbPromptWhen.Conditional
+         .PromptWhen = pbPromptWhen.pbHideWhenNotValue
          .DependentsOnPrompt = AddFixAmtPrompt
          .DependentsOnValuesArray = New System.Collections.ArrayList(1)
          .DependentsOnValuesArray.Add("<Other>")

@@ -24,6 +24,19 @@ Partial Public NotInheritable Class alteviaAR2501
   Shared Sub New()
     Init()
   End Sub
+
+  Private Shared Sub Init()
+    mTaxObjId = pbTaxObjId.AR
+    mTaxObjName = "Arkansas"
+    mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+    mImplementationDate = DateChange.ChangeDate("1-1-2025")
+    ' The top rate of the W/H table. InitWH copies it into DeftRate and the Flat % default, so it
+    ' is set first.
+    mDeftSupRate = 0.039
+    mBonusRate = 0.039
+    InitWH()
+    InitOtherTaxes()
+  End Sub
 #End Region
 
 #Region "Demo/Testing"

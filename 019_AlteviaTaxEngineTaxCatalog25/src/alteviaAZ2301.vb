@@ -23,6 +23,18 @@ Partial Public NotInheritable Class alteviaAZ2301
   Shared Sub New()
     Init()
   End Sub
+
+  Private Shared Sub Init()
+    mTaxObjId = pbTaxObjId.AZ
+    mTaxObjName = "Arizona"
+    mEffectiveDate = DateChange.ChangeDate("1-1-2023")
+    mImplementationDate = DateChange.ChangeDate("1-1-2023")
+    ' The 2.0% default of the % of AGI list. InitWH copies it into DeftRate, so it is set first.
+    mDeftSupRate = 0.02
+    mBonusRate = 0.02
+    InitWH()
+    InitOtherTaxes()
+  End Sub
 #End Region
 
 #Region "Demo/Testing"

@@ -331,6 +331,7 @@ Public NotInheritable Class alteviaFed2501
 
         td.PreTaxRec = New alteviaPreTaxRecognizer(True)
         td.PreTaxRec.RecognizePlan(pbPreTaxType.Gross) = False
+        td.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401kCatchUp) = False
         td.PreTaxRec.RecognizePlan(pbPreTaxType.FirstTier) = True
         td.PreTaxRec.RecognizePlan(pbPreTaxType.SecondTier) = True
 
@@ -363,6 +364,7 @@ Public NotInheritable Class alteviaFed2501
         td.Name = "MC"
         td.PreTaxRec = New alteviaPreTaxRecognizer(True)
         td.PreTaxRec.RecognizePlan(pbPreTaxType.Gross) = False
+        td.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401kCatchUp) = False
         td.PreTaxRec.RecognizePlan(pbPreTaxType.FirstTier) = True
         td.PreTaxRec.RecognizePlan(pbPreTaxType.SecondTier) = True
 
@@ -392,6 +394,7 @@ Public NotInheritable Class alteviaFed2501
         td.Name = "MCST"
         td.PreTaxRec = New alteviaPreTaxRecognizer(True)
         td.PreTaxRec.RecognizePlan(pbPreTaxType.Gross) = False
+        td.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401kCatchUp) = False
         td.PreTaxRec.RecognizePlan(pbPreTaxType.FirstTier) = True
         td.PreTaxRec.RecognizePlan(pbPreTaxType.SecondTier) = True
 

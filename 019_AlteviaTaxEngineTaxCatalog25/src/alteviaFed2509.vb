@@ -181,6 +181,7 @@ Public NotInheritable Class alteviaFed2509
       tDef.PreTaxRec = New alteviaPreTaxRecognizer(True)
       ' Like withholding, only the g125 and H125 pretax plans are recognized here.
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.NONE) = False
+      tDef.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401kCatchUp) = False
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.g125) = True
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.H125) = True
       ' 6.2% from the zero row, capped by the first row at 176,100 of wages and 10,918.20 of
@@ -206,6 +207,7 @@ Public NotInheritable Class alteviaFed2509
       tDef.Name = "MC"
       tDef.PreTaxRec = New alteviaPreTaxRecognizer(True)
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.NONE) = False
+      tDef.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401kCatchUp) = False
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.g125) = True
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.H125) = True
       tDef.TaxRateType = pbTaxRateType.FlatRate
@@ -226,6 +228,7 @@ Public NotInheritable Class alteviaFed2509
       tDef.Name = "MCST"
       tDef.PreTaxRec = New alteviaPreTaxRecognizer(True)
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.NONE) = False
+      tDef.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401kCatchUp) = False
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.g125) = True
       tDef.PreTaxRec.RecognizePlan(pbPreTaxType.H125) = True
       tDef.TaxRateType = pbTaxRateType.TableFlatOverOver

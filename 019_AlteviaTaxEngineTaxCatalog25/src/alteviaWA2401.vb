@@ -156,6 +156,16 @@ Partial Public NotInheritable Class alteviaWA2401
    Shared Sub New()
       Init()
    End Sub
+
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.WA
+      mTaxObjName = "Washington"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2024")
+      mImplementationDate = DateChange.ChangeDate("1-1-2024")
+      ' FPL is added before WA Cares, matching their exclude codes.
+      InitWH()
+      InitOtherTaxes()
+   End Sub
 #End Region
 
 #End Region
