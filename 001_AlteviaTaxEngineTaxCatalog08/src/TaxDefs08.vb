@@ -94,7 +94,7 @@ Public NotInheritable Class alteviaID0501
         'Define the Tax...
         '-----------------
         Dim TaxDesc As New alteviaTaxDescription
-        TaxDesc.ExcludeCode = pbExclude.W4
+        TaxDesc.ExcludeCode = pbExclude.StWh
         TaxDesc.ShortName = "W/H"
         ' The description is added to the collection before its remaining fields are set. The
         ' fields set afterward still have to be filled before the object is used.
@@ -279,7 +279,7 @@ Public NotInheritable Class alteviaID0801
         'Define the Tax...
         '-----------------
         Dim TaxDesc As New alteviaTaxDescription
-        TaxDesc.ExcludeCode = pbExclude.W4
+        TaxDesc.ExcludeCode = pbExclude.StWh
         TaxDesc.ShortName = "W/H"
         mEmpTaxDecs.Add(TaxDesc)
         TaxDesc.LongName = "Withholding Tax"
@@ -423,7 +423,7 @@ Public NotInheritable Class alteviaIL0301
         'Define the Tax...
         '-----------------
         Dim TaxDesc As New alteviaTaxDescription
-        TaxDesc.ExcludeCode = pbExclude.W4
+        TaxDesc.ExcludeCode = pbExclude.StWh
         TaxDesc.ShortName = "W/H"
         mEmpTaxDecs.Add(TaxDesc)
         TaxDesc.LongName = "Withholding Tax"

@@ -102,7 +102,7 @@ Public NotInheritable Class alteviaAR0301
         Dim P2 As New alteviaPrompt
         P2.Desc = "Allowances"
         P2.Type = pbInterfaces2.pbPromptType.NumberBox
-        P2.SubType = pbInterfaces2.pbPromptSubType.Dollars
+        P2.SubType = pbInterfaces2.pbPromptSubType.pbPostTaxQuantity
         P2.ValueType = pbInterfaces2.pbPromptValueType.Money
         P2.DeftValue = 0
         P2.AssocValue = mStdAllow
@@ -135,7 +135,7 @@ Public NotInheritable Class alteviaAR0301
         P2.PickList.Add("1", "Reduce Tax to 1/3")
         P2.PickList.Add("2", "Reduce Tax to 2/3")
 
-        ' OtherPostTaxAdjustment reads this option as PromptValues(2). Adding, removing or
+        ' OtherPostTaxAdjustment reads this option as PromptValues(3). Adding, removing or
         ' reordering prompts in InitWH shifts which value that reads.
         P2.PromptWhen = pbInterfaces2.pbPromptWhen.OnDependentNoMatch
         P2.DependentsOnPrompt = P1
@@ -194,7 +194,7 @@ Public NotInheritable Class alteviaAR0301
 
         With TheTax
             'If Arkansas low income option has been selected, pick up the tax
-            Select Case CStr(.PromptValues(2))
+            Select Case CStr(.PromptValues(3))
                 Case "0"        'No Low Income Reduction
                     Exit Sub
                 Case "1"        'Reduce Tax to 1/3 of Result
@@ -220,7 +220,7 @@ Public NotInheritable Class alteviaAR0301
         Dim ErrMsg As String = ""
         With TheTax
             'If Arkansas low income option has been selected, pick up the tax
-            Select Case CStr(.PromptValues(2))
+            Select Case CStr(.PromptValues(3))
                 ' Option 0 exits before anything is added to CalcDesc.
                 Case "0"        'No Low Income Reduction
                     Exit Sub

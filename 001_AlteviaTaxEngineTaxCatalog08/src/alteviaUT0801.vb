@@ -56,7 +56,7 @@ Public NotInheritable Class alteviaUT0801
 		'WH
 
 		Dim mTaxDef As New alteviaTaxDefinition
-		mTaxDef.TaxRateType = pbTaxRateType.Flat
+		mTaxDef.TaxRateType = pbTaxRateType.pbStepRateTax
 		mTaxDef.Name = "W/H"
 		mTaxDef.ReqWholeDollarRound = False
 

@@ -68,7 +68,7 @@ Public NotInheritable Class alteviaVA0801
         'WH
 
 		Dim mTaxDef As New alteviaTaxDefinition
-        mTaxDef.TaxRateType = pbTaxRateType.Flat
+        mTaxDef.TaxRateType = pbTaxRateType.pbStepRateTax
         mTaxDef.Name = "W/H"
         mTaxDef.ReqWholeDollarRound = False
 

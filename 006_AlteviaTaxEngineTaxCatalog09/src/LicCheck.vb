@@ -185,7 +185,7 @@ End Class
 
             '========== UI Tax Decs ======= 
             Dim UnempTaxDesc As New alteviaTaxDescription
-            UnempTaxDesc.ExcludeCode = pbInterfaces2.pbExclude.Unemployment
+            UnempTaxDesc.ExcludeCode = pbInterfaces2.pbExclude.StLocal1
             UnempTaxDesc.ShortName = "Unempl. Tax"
             UnempTaxDesc.LongName = "Unemployment Compensation Fund"
             UnempTaxDesc.TaxDefinitions = New alteviaTaxDefinitions

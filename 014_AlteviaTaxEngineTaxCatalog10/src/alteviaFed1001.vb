@@ -70,7 +70,7 @@ Implements IFedTaxObj
         Dim TheTax As New alteviaTaxDefinition
         Dim TheTable As alteviaTaxTable
         With TheTax
-            .TaxRateType = pbTaxRateType.Bracketed
+            .TaxRateType = pbTaxRateType.pbStepRateTax
             .Name = "W/H"
             .ReqWholeDollarRound = False
             .DeftRate = mDeftSupRate
@@ -193,7 +193,7 @@ Implements IFedTaxObj
         Dim TheTable As alteviaTaxTable
         Dim ThePrompt As alteviaPrompt
         With TheTax
-            .TaxRateType = pbTaxRateType.Bracketed
+            .TaxRateType = pbTaxRateType.pbStepRateTax
             .Name = "AEIC"
             .ReqWholeDollarRound = False
             .DeftRate = 0
@@ -265,7 +265,7 @@ Implements IFedTaxObj
             .PreTaxRec.RecognizePlan(pbPreTaxType.Retire401K) = False
             .PreTaxRec.RecognizePlan(pbPreTaxType.Retirement501C) = False
             .PreTaxRec.RecognizePlan(pbPreTaxType.Retirement125) = False
-            .TaxRateType = pbTaxRateType.Bracketed
+            .TaxRateType = pbTaxRateType.pbTaxWithMax
             'table
             TheTable = .TaxTables.Add("SS")
             ' From 106800 up, the tax stays at the 6621.60 cap with a 0 rate. Below that, 6.2%

@@ -6,7 +6,7 @@ Imports Altevia.TaxEngine.pbInterfaces2
 ''' Alaska 2011 catalog object. The shared constructor fills the shared fields once, and every
 ''' instance copies those same values.
 ''' </summary>
-Public NotInheritable Class alteviaAK1101
+Partial Public NotInheritable Class alteviaAK1101
     Inherits alteviaTaxObject
     Friend Sub New(ByVal IsDemo As Boolean)
         mIsDemo = IsDemo

@@ -156,7 +156,7 @@ Public Class alteviaCT1101
 
       aPrompt = New alteviaPrompt
       aPrompt.Desc = "Remaining Chks"
-      aPrompt.Type = pbPromptType.TextBox
+      aPrompt.Type = pbPromptType.pbUpDownNum
       aPrompt.SubType = pbPromptSubType.Int
       aPrompt.ValueType = pbPromptValueType.IntegerType
       aPrompt.DeftValue = 1
@@ -210,7 +210,7 @@ Public Class alteviaCT1101
       'Added W/H
       aPrompt = New alteviaPrompt
       aPrompt.Desc = "Added W/H"
-      aPrompt.Type = pbPromptType.Number
+      aPrompt.Type = pbPromptType.pbAddedWh
       aPrompt.ValueType = pbPromptValueType.NumberType
       aPrompt.DeftValue = 0
       .UIPrompts.Add(aPrompt)
