@@ -31,7 +31,7 @@ Public NotInheritable Class alteviaNY2501
   Private Const mMaxSdiTax As Double = 31.2
   Private Const mFplRate As Double = 0.00388
   Private Const mMaxFplwages As Double = 91374
-  Private Const mMaxFplTax As Double = 333.25
+  Private Const mMaxFplTax As Double = 354.53
   Private Const mStdAllow As Double = 1000
   Private Const mNycStdAllow As Double = 1000
   Private Const mNycDeftSupRate As Double = 0.0425
@@ -242,7 +242,7 @@ Public NotInheritable Class alteviaNY2501
     '**************************************************
     Dim cytTxDesc As New alteviaTaxDescription
     With cytTxDesc
-      .ExcludeCode = pbExclude.CityTax
+      .ExcludeCode = pbExclude.StLocal3
       .ShortName = "City Tax"
       .LongName = "City Income Tax"
       .TaxDefinitions = New alteviaTaxDefinitions

@@ -22,6 +22,20 @@ Partial Public NotInheritable Class alteviaOH2402
     Shared Sub New()
         Init()
     End Sub
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbOH
+        mTaxObjName = "Ohio"
+        ' Catalog 2024 revision 2024-C: Ohio top rate from 4.41 to 3.8%, effective 7/1/24.
+        mEffectiveDate = DateChange.ChangeDate("7-1-2024")
+        mImplementationDate = DateChange.ChangeDate("7-1-2024")
+        ' The default flat rate is the top bracket rate of the W/H table.
+        mDeftSupRate = 0.038
+        mBonusRate = 0.038
+        mBonusRateTip = ""
+        ' InitWH reads mDeftSupRate and adds W/H first; GetTaxableEarnings reads it as tax 0.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     Private Shared mFedTaxAmtsNeeded As Boolean
     Private Shared ReadOnly mEmpTaxDecs As New alteviaTaxDescriptions
     Private Shared ReadOnly mEmperTaxDecs As New alteviaTaxDescriptions
@@ -65,7 +79,7 @@ Partial Public NotInheritable Class alteviaOH2402
         Dim P2 As New alteviaPrompt
         P2.PickList = PL
         P2.Desc = "Status"
-        P2.Type = pbPromptType.Pick
+        P2.Type = pbPromptType.pbMarital
         P2.ValueType = pbPromptValueType.String
         P2.DeftValue = "N"
         TDesc.UIPrompts.Add(P2)
@@ -120,7 +134,7 @@ Partial Public NotInheritable Class alteviaOH2402
         P = New alteviaPrompt
         LastCityTaxPrompt = P
         P.Desc = TaxDesc.ShortName
-        P.Type = pbPromptType.Pick
+        P.Type = pbPromptType.pbPickLocality
         P.ValueType = pbPromptValueType.String
         ' "<Other>" must match the name of a definition below and the dependency value of the
         ' City% prompt.
@@ -288,7 +302,7 @@ Partial Public NotInheritable Class alteviaOH2402
         P = New alteviaPrompt
         LastCityTaxPrompt = P
         P.Desc = TaxDesc.ShortName
-        P.Type = pbPromptType.Pick
+        P.Type = pbPromptType.pbPickLocality
         P.ValueType = pbPromptValueType.String
         P.DeftValue = "<Other>"
         TaxDesc.UIPrompts.Add(P)

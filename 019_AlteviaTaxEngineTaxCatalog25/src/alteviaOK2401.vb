@@ -90,7 +90,7 @@ Public NotInheritable Class alteviaOK2401
         Dim P2 As New alteviaPrompt
         P2.PickList = PL
         P2.Desc = "Status"
-        P2.Type = pbPromptType.Pick
+        P2.Type = pbPromptType.pbMarital
         P2.ValueType = pbPromptValueType.String
         ' This default and the demo status must stay equal to a pick list key that also names a
         ' tax table.

@@ -33,6 +33,21 @@ Partial Public NotInheritable Class alteviaOR2501
     Shared Sub New()
         Init()
     End Sub
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbOR
+        mTaxObjName = "Oregon"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' The default flat rate is the top bracket rate of the W/H tables.
+        mDeftSupRate = 0.099
+        mBonusRate = 0.099
+        mBonusRateTip = ""
+        ' OtherPreTaxCredit subtracts the federal W/H, so the federal amounts are needed.
+        mFedTaxAmtsNeeded = True
+        ' InitWH reads mDeftSupRate and adds W/H first, ahead of WBF, transit tax and paid leave.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     Private Shared Sub InitWH()
         Dim xPrompt As alteviaPrompt
         Dim xMaritalPrompt As alteviaPrompt
@@ -80,7 +95,7 @@ Partial Public NotInheritable Class alteviaOR2501
 
         xTaxDescription.LongName = "Withholding Tax"
         xTaxDescription.TaxDefinitions = New alteviaTaxDefinitions
-        xTaxDescription.TaxType = pbTaxType.PostTaxTax
+        xTaxDescription.TaxType = pbTaxType.pbWhTax
         xTaxDescription.TaxDefinitions.Add(xTaxDef)
 
         '/////////////////////////////////////////////////
@@ -131,7 +146,7 @@ Partial Public NotInheritable Class alteviaOR2501
 
         xPrompt = New alteviaPrompt
         xPrompt.Desc = "Added W/H"
-        xPrompt.Type = pbPromptType.ValuedAmount
+        xPrompt.Type = pbPromptType.pbAddedWh
         xPrompt.ValueType = pbPromptValueType.Amount
         xPrompt.DeftValue = 0
         xTaxDescription.UIPrompts.Add(xPrompt)
@@ -159,7 +174,7 @@ Partial Public NotInheritable Class alteviaOR2501
         xTaxDescription.LongName = "Workers Benefit Fund"
         xTaxDescription.TaxDefinitions = New alteviaTaxDefinitions
         xTaxDescription.TaxDefinitions.Add(xTaxDef)
-        xTaxDescription.TaxType = pbTaxType.PostTaxTax
+        xTaxDescription.TaxType = pbTaxType.pbOtherEntityTax
         mEmpTaxDecs.Add(xTaxDescription)
 
         '/////////////////////////////////////////////////
@@ -177,7 +192,7 @@ Partial Public NotInheritable Class alteviaOR2501
         '/////////////////////////////////////////////////
         xPrompt = New alteviaPrompt
         xPrompt.Desc = "WBF Rate(%)"
-        xPrompt.Type = pbPromptType.ValuedAmount
+        xPrompt.Type = pbPromptType.pbRate
         xPrompt.ValueType = pbPromptValueType.Percent
         ' Read as a per-hour rate by CalcEmployeeOtherTax, so 0.01 charges one cent per hour.
         xPrompt.DeftValue = 0.01 '09052017 PL
@@ -188,7 +203,7 @@ Partial Public NotInheritable Class alteviaOR2501
 
         xTaxDef.Name = "STT"
         xTaxDef.PreTaxRec = New alteviaPreTaxRecognizer(True)
-        xTaxDef.TaxRateType = pbTaxRateType.LinearRateMinusStdExemp
+        xTaxDef.TaxRateType = pbTaxRateType.pbFlatRateTax
         xTable = xTaxDef.TaxTables.Add("STT")
         xTable.Add(0.0, 0.0, mStateTransitTaxRate)
 
@@ -199,7 +214,7 @@ Partial Public NotInheritable Class alteviaOR2501
         xTaxDescription.LongName = "State Transit Tax"
         xTaxDescription.TaxDefinitions = New alteviaTaxDefinitions
         xTaxDescription.TaxDefinitions.Add(xTaxDef)
-        xTaxDescription.TaxType = pbTaxType.PostTaxTax
+        xTaxDescription.TaxType = pbTaxType.pbOtherEntityTax
         mEmpTaxDecs.Add(xTaxDescription)
 
         '/////////////////////////////////////////////////
@@ -207,7 +222,7 @@ Partial Public NotInheritable Class alteviaOR2501
         '/////////////////////////////////////////////////
         xPrompt = New alteviaPrompt
         xPrompt.Desc = "STT Rate(%)"
-        xPrompt.Type = pbPromptType.ValuedAmount
+        xPrompt.Type = pbPromptType.pbRate
         xPrompt.ValueType = pbPromptValueType.Percent
         xPrompt.DeftValue = mStateTransitTaxRate
         xTaxDescription.UIPrompts.Add(xPrompt)
@@ -217,9 +232,9 @@ Partial Public NotInheritable Class alteviaOR2501
         xTaxDef.Name = "PL"
         xTaxDef.PreTaxRec = New alteviaPreTaxRecognizer(False)
         xTaxDef.PreTaxRec.RecognizePlan(pbPreTaxType._125) = True
-        xTaxDef.TaxRateType = pbTaxRateType.LinearRateMinusStdExemp
+        xTaxDef.TaxRateType = pbTaxRateType.pbTaxWithMax
         xTable = xTaxDef.TaxTables.Add("PL")
-        xTable.Add(mMaxFplTax, 6.3396, 0.0) '<-Live???????????
+        xTable.Add(mMaxFplwages, mMaxFplTax, 0.0) '<-Live???????????
         xTable.Add(0.0, 0.0, mFplRate)
 
         xTaxDescription = New alteviaTaxDescription
@@ -229,7 +244,7 @@ Partial Public NotInheritable Class alteviaOR2501
         xTaxDescription.LongName = "Paid Leave"
         xTaxDescription.TaxDefinitions = New alteviaTaxDefinitions
         xTaxDescription.TaxDefinitions.Add(xTaxDef)
-        xTaxDescription.TaxType = pbTaxType.PostTaxTax
+        xTaxDescription.TaxType = pbTaxType.pbOtherEntityTax
         mEmpTaxDecs.Add(xTaxDescription)
 
         '/////////////////////////////////////////////////
@@ -237,7 +252,7 @@ Partial Public NotInheritable Class alteviaOR2501
         '/////////////////////////////////////////////////
         xPrompt = New alteviaPrompt
         xPrompt.Desc = "PL Rate(%)"
-        xPrompt.Type = pbPromptType.ValuedAmount
+        xPrompt.Type = pbPromptType.pbRate
         xPrompt.ValueType = pbPromptValueType.Percent
         xPrompt.DeftValue = mFplRate '09052017 PL
         xTaxDescription.UIPrompts.Add(xPrompt)

@@ -40,6 +40,21 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbPA
+        mTaxObjName = "Pennsylvania"
+        mEffectiveDate = ChangeDate("1-1-2023")
+        mImplementationDate = ChangeDate("1-1-2023")
+        ' Pennsylvania's flat personal income tax rate, 3.07%. It is the only row of the "N" table
+        ' and the Flat % default, so it is set before InitWH runs.
+        mDeftSupRate = 0.0307
+        mBonusRate = 0.0307
+        mBonusRateTip = ""
+        ' W/H must be employee tax 0, ahead of UI, EIT and LST.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitOtherTaxes()
         Dim WH As New alteviaTaxDefinition
         Dim aUsedForTaxTable As alteviaTaxTable
@@ -48,7 +63,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         WH.TaxTables = New alteviaTaxTables
         WH.Name = "SUI"
         WH.PreTaxRec = New alteviaPreTaxRecognizer(False)
-        WH.TaxRateType = pbTaxRateType.Percent
+        WH.TaxRateType = pbTaxRateType.pbFlatRateTax
         tbl1 = WH.TaxTables.Add("")
         ' 0.0007 is 0.07%. It is stored as a fraction, like the city rates below.
         tbl1.Add(0, 0, mUIRate)
@@ -59,7 +74,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         taxdesc_SUI.LongName = "Unemployment Insurance"
         taxdesc_SUI.TaxDefinitions = New alteviaTaxDefinitions
         taxdesc_SUI.TaxDefinitions.Add(WH)
-        taxdesc_SUI.TaxType = pbTaxType.Local
+        taxdesc_SUI.TaxType = pbTaxType.pbOtherEntityTax
         mEmpTaxDecs.Add(taxdesc_SUI)
         ' The same description is added to both the employee and employer lists, so any later
         ' change to it shows up in both.
@@ -81,7 +96,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         localPicklist = localPrmpt
 
         localPrmpt.Desc = taxdesc_SUI.ShortName
-        localPrmpt.Type = pbPromptType.PickList
+        localPrmpt.Type = pbPromptType.pbPickLocality
         localPrmpt.ValueType = pbPromptValueType.TextualString
         localPrmpt.DeftValue = "<Other>"
         taxdesc_SUI.UIPrompts.Add(localPrmpt)
@@ -119,7 +134,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         aTaxDefinition.Name = "<Other>"
         aTaxDefinition.PreTaxRec = pretaxrec1
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         tax1 = aUsedForTaxTable.Add(0, 0, 0)
         taxdesc_SUI.TaxDefinitions.Add(aTaxDefinition)
 
@@ -127,7 +142,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aTaxDefinition = New alteviaTaxDefinition
         aTaxDefinition.Name = "Akron"
         aTaxDefinition.PreTaxRec = pretaxrec1
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         ' 0.02 is 2%. Likewise 0.0375 is 3.75%, 0.0344 is 3.44%, 0.03 is 3% and 0.01 is 1%.
         tax1 = aUsedForTaxTable.Add(0, 0, 0.02)
@@ -137,7 +152,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aTaxDefinition = New alteviaTaxDefinition
         aTaxDefinition.Name = "Philadelphia(R)"
         aTaxDefinition.PreTaxRec = New alteviaPreTaxRecognizer(False)
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         tax1 = aUsedForTaxTable.Add(0, 0, 0.0375)
         taxdesc_SUI.TaxDefinitions.Add(aTaxDefinition)
@@ -146,7 +161,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aTaxDefinition = New alteviaTaxDefinition
         aTaxDefinition.Name = "Philadelphia(NR)"
         aTaxDefinition.PreTaxRec = New alteviaPreTaxRecognizer(False)
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         tax1 = aUsedForTaxTable.Add(0, 0, 0.0344)
         taxdesc_SUI.TaxDefinitions.Add(aTaxDefinition)
@@ -155,7 +170,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aTaxDefinition = New alteviaTaxDefinition
         aTaxDefinition.Name = "Pittsburg"
         aTaxDefinition.PreTaxRec = pretaxrec1
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         tax1 = aUsedForTaxTable.Add(0, 0, 0.03)
         taxdesc_SUI.TaxDefinitions.Add(aTaxDefinition)
@@ -164,7 +179,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aTaxDefinition = New alteviaTaxDefinition
         aTaxDefinition.Name = "Scranton(R)"
         aTaxDefinition.PreTaxRec = pretaxrec1
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         tax1 = aUsedForTaxTable.Add(0, 0, 0.034)
         taxdesc_SUI.TaxDefinitions.Add(aTaxDefinition)
@@ -173,7 +188,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         aTaxDefinition = New alteviaTaxDefinition
         aTaxDefinition.Name = "Scranton(NR)"
         aTaxDefinition.PreTaxRec = pretaxrec1
-        aTaxDefinition.TaxRateType = pbTaxRateType.Percent
+        aTaxDefinition.TaxRateType = pbTaxRateType.pbFlatRateTax
         aUsedForTaxTable = aTaxDefinition.TaxTables.Add("")
         tax1 = aUsedForTaxTable.Add(0, 0, 0.01)
         taxdesc_SUI.TaxDefinitions.Add(aTaxDefinition)
@@ -213,7 +228,7 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         Dim aUsedForTaxTable As alteviaTaxTable
 
         'WithHolding
-        WH.TaxRateType = pbTaxRateType.Percent
+        WH.TaxRateType = pbTaxRateType.pbFlatRateTax
         WH.Name = "W/H"
         WH.ReqWholeDollarRound = False
         ' mDeftSupRate is a Double, so its current value is copied here. It must be assigned
@@ -221,11 +236,11 @@ Partial Public NotInheritable Class alteviaPA2301 : Inherits alteviaTaxObject
         ' table row.
         WH.DeftRate = mDeftSupRate
         WH.PreTaxRec = New alteviaPreTaxRecognizer(True)
-        ' Basic medical plans are excluded while contributory medical and retirement plans are
-        ' recognized. BasicMed is likewise off in pretaxrec1.
+        ' BasicMed (the 401(k) plan, taxable for PA) is not recognized, while section 125 and HSA
+        ' plans are. BasicMed is likewise off in pretaxrec1.
         WH.PreTaxRec.RecognizePlan(pbPreTaxType.BasicMed) = False
         WH.PreTaxRec.RecognizePlan(pbPreTaxType.ContribMed) = True
-        WH.PreTaxRec.RecognizePlan(pbPreTaxType.Retirement) = True
+        WH.PreTaxRec.RecognizePlan(pbPreTaxType.PlanHSA) = True
 
         ' The table key "N" is the same code as the Normal status and the status prompt
         ' default.

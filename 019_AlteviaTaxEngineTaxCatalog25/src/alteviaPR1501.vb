@@ -45,6 +45,19 @@ Partial Public NotInheritable Class alteviaPR1501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbInterfaces2.pbTaxObjId.pbPR
+        mTaxObjName = "Puerto Rico"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2015")
+        mImplementationDate = DateChange.ChangeDate("1-1-2015")
+        ' The default flat rate is the top bracket rate of the W/H table; InitWH reads it.
+        mDeftSupRate = 0.33
+        mBonusRate = 0.33
+        mBonusRateTip = ""
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim TheTaxDef As New TaxObjects.alteviaTaxDefinition
         TheTaxDef.TaxRateType = pbInterfaces2.pbTaxRateType.Progressive
@@ -55,7 +68,7 @@ Partial Public NotInheritable Class alteviaPR1501
 
         'Define Pre - Tax Recognition
         TheTaxDef.PreTaxRec = New TaxObjects.alteviaPreTaxRecognizer(True) 'Idenitfied
-        TheTaxDef.PreTaxRec.RecognizePlan(pbInterfaces2.pbPreTaxType.cafeteria) = False
+        TheTaxDef.PreTaxRec.RecognizePlan(pbInterfaces2.pbPreTaxType.PlanHSA) = False
         TheTaxDef.PreTaxRec.RecognizePlan(pbInterfaces2.pbPreTaxType.IRS125) = True
 
         'Set Progressive Tax Table

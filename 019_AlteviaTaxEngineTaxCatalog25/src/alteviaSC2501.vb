@@ -25,6 +25,19 @@ Partial Public NotInheritable Class alteviaSC2501
     Init()
   End Sub
 
+  Private Shared Sub Init()
+    mTaxObjId = pbTaxObjId.pbSC
+    mTaxObjName = "South Carolina"
+    mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+    mImplementationDate = DateChange.ChangeDate("1-1-2025")
+    ' The default flat rate is the top bracket rate of the W/H table; InitWH reads it.
+    mDeftSupRate = 0.062
+    mBonusRate = 0.062
+    mBonusRateTip = ""
+    InitWH()
+    InitOtherTaxes()
+  End Sub
+
   Private Shared Sub InitWH()
     Dim W As alteviaTaxDefinition
     Dim Tb As alteviaTaxTable

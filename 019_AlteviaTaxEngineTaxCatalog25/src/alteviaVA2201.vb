@@ -35,7 +35,7 @@ Partial Public NotInheritable Class alteviaVA2201
 
       Dim aWHDef As New alteviaTaxDefinition
       With aWHDef
-         .TaxRateType = pbTaxRateType.PercentofDollar
+         .TaxRateType = pbTaxRateType.pbStepRateTax
          .Name = "W/H"
          .ReqWholeDollarRound = False
          .DeftRate = mDeftSupRate
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class alteviaVA2201
          With anAddWHprompt
             .Desc = "Added W/H"
             .Type = pbPromptType.OngoingAmount
-            .ValueType = pbPromptValueType.int
+            .ValueType = pbPromptValueType.pbDouble
             .DeftValue = 0
          End With
          .UIPrompts.Add(anAddWHprompt)
@@ -183,6 +183,20 @@ Partial Public NotInheritable Class alteviaVA2201
    ''' </summary>
    Shared Sub New()
       Init()
+   End Sub
+
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.pbVA
+      mTaxObjName = "Virginia"
+      ' Catalog 2022 revision 2022-D.3: Virginia std. exemption from $4,500 to $8,000.
+      mEffectiveDate = DateChange.ChangeDate("10-1-2022")
+      mImplementationDate = DateChange.ChangeDate("10-6-2022")
+      ' The default flat rate is the top bracket rate of the W/H table; InitWH reads it.
+      mDeftSupRate = 0.0575
+      mBonusRate = 0.0575
+      mBonusRateTip = ""
+      InitWH()
+      InitOtherTaxes()
    End Sub
 #End Region
 

@@ -35,7 +35,7 @@ Partial Public NotInheritable Class alteviaVA2401
 
       Dim aWHDef As New alteviaTaxDefinition
       With aWHDef
-         .TaxRateType = pbTaxRateType.PercentofDollar
+         .TaxRateType = pbTaxRateType.pbStepRateTax
          .Name = "W/H"
          .ReqWholeDollarRound = False
          .DeftRate = mDeftSupRate
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class alteviaVA2401
          With anAddWHprompt
             .Desc = "Added W/H"
             .Type = pbPromptType.OngoingAmount
-            .ValueType = pbPromptValueType.int
+            .ValueType = pbPromptValueType.pbDouble
             .DeftValue = 0
          End With
          .UIPrompts.Add(anAddWHprompt)
@@ -181,6 +181,20 @@ Partial Public NotInheritable Class alteviaVA2401
    ''' </summary>
    Shared Sub New()
       Init()
+   End Sub
+
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.pbVA
+      mTaxObjName = "Virginia"
+      ' Catalog 2024 takes this class for all of 2024, and from 4/1/2024 by implementation date.
+      mEffectiveDate = DateChange.ChangeDate("1-1-2024")
+      mImplementationDate = DateChange.ChangeDate("4-1-2024")
+      ' The default flat rate is the top bracket rate of the W/H table; InitWH reads it.
+      mDeftSupRate = 0.0575
+      mBonusRate = 0.0575
+      mBonusRateTip = ""
+      InitWH()
+      InitOtherTaxes()
    End Sub
 #End Region
 

@@ -35,7 +35,7 @@ Partial Public NotInheritable Class alteviaVT2501
 
       Dim aTheRegWHDef As New alteviaTaxDefinition
       With aTheRegWHDef
-         .TaxRateType = pbTaxRateType.PercentofDollar
+         .TaxRateType = pbTaxRateType.pbStepRateTax
          .Name = "W/H"
          .ReqWholeDollarRound = False
          .DeftRate = mDeftSupRate
@@ -127,7 +127,7 @@ Partial Public NotInheritable Class alteviaVT2501
          With anAddWHprompt
             .Desc = "Added W/H"
             .Type = pbPromptType.OngoingAmount
-            .ValueType = pbPromptValueType.int
+            .ValueType = pbPromptValueType.pbDouble
             .DeftValue = 0
          End With
          .UIPrompts.Add(anAddWHprompt)
@@ -178,6 +178,19 @@ Partial Public NotInheritable Class alteviaVT2501
    ''' </summary>
    Shared Sub New()
       Init()
+   End Sub
+
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.pbVT
+      mTaxObjName = "Vermont"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+      mImplementationDate = DateChange.ChangeDate("1-1-2025")
+      ' The default flat rate is the top bracket rate of the W/H tables; InitWH reads it.
+      mDeftSupRate = 0.0875
+      mBonusRate = 0.0875
+      mBonusRateTip = ""
+      InitWH()
+      InitOtherTaxes()
    End Sub
 #End Region
 

@@ -30,6 +30,22 @@ Partial Public NotInheritable Class alteviaWI2201
     End Sub
 
     ''' <summary>
+    ''' Sets the shared values; InitWH reads mDeftSupRate, so the rates come first.
+    ''' </summary>
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbWI
+        mTaxObjName = "Wisconsin"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2022")
+        mImplementationDate = DateChange.ChangeDate("1-1-2022")
+        ' The default flat rate is the top bracket rate of the W/H table.
+        mDeftSupRate = 0.0765
+        mBonusRate = 0.0765
+        mBonusRateTip = ""
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
+    ''' <summary>
     ''' Initialize withholding taxable data.
     ''' </summary>
     Private Shared Sub InitWH()
@@ -177,7 +193,7 @@ Partial Public NotInheritable Class alteviaWI2201
                 Case "M"
                     Allow1 = 9461.0
                     limit2 = 73032.0
-                    limit1 = 25725.0
+                    limit1 = 25727.0
                     x = 0.2
                 Case "S"
                     Allow1 = 6702.0

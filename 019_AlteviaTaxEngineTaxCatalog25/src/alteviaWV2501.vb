@@ -27,6 +27,22 @@ Partial Public NotInheritable Class alteviaWV2501
     End Sub
 
     ''' <summary>
+    ''' Sets the shared values; InitWH reads mDeftSupRate and adds W/H ahead of the city tax.
+    ''' </summary>
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbWV
+        mTaxObjName = "West Virginia"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' The default flat rate is the top bracket rate of the W/H tables.
+        mDeftSupRate = 0.0482
+        mBonusRate = 0.0482
+        mBonusRateTip = ""
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
+    ''' <summary>
     ''' Initialize withholding taxable data.
     ''' </summary>
     Private Shared Sub InitWH()
