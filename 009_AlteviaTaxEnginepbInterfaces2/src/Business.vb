@@ -1261,7 +1261,6 @@ Public Enum pbPromptValueType
   Num = pbInteger
   Number = pbInteger
   NumberType = pbDouble
-  Numeric = pbDouble
   Numeric0 = pbInteger
   Numeric2 = pbDouble
   Numeric2Digit = pbDouble
@@ -1664,7 +1663,6 @@ Public Enum pbTaxType
   IncomeWithholding = pbWhTax
   IT = pbWhTax
   LOC = pbLocalTax
-  Local = pbLocalTax
   Local_LocalIncomeTax = pbLocalTax
   Local_SupplementalTaxOnWithholding = pbOtherEntityTax
   Local_Withholding = pbWhTax
