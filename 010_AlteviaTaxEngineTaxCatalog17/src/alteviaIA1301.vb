@@ -138,7 +138,7 @@ Public NotInheritable Class alteviaIA1301
             TheP = New TaxObjects.alteviaPrompt
             TheP.Desc = "Exemptions"
             TheP.Type = pbInterfaces2.pbPromptType.Exemption
-            TheP.SubType = pbInterfaces2.pbPromptSubType.AmtPerExempt
+            TheP.SubType = pbInterfaces2.pbPromptSubType.pbPostTaxQuantity
             TheP.ValueType = pbInterfaces2.pbPromptValueType.Whole
             TheP.DeftValue = 0
             ' Each exemption claimed is paired with mStdAllow (40) through AssocValue.

@@ -141,7 +141,7 @@ Public NotInheritable Class alteviaID1601
             TheP = New TaxObjects.alteviaPrompt
             TheP.Desc = "Exemptions"    '"Std Allow"
             TheP.Type = pbInterfaces2.pbPromptType.Exemption
-            TheP.SubType = pbInterfaces2.pbPromptSubType.AmtPerExempt
+            TheP.SubType = pbInterfaces2.pbPromptSubType.pbPreTaxQuantity
             TheP.ValueType = pbInterfaces2.pbPromptValueType.Whole
             TheP.DeftValue = 0
             ' Each exemption claimed is paired with 4050 through AssocValue.

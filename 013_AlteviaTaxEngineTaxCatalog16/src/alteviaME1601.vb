@@ -119,7 +119,7 @@ Public NotInheritable Class alteviaME1601
                 With oBadAlangPrompt
                     .Desc = "Exemptions"
                     .Type = AlteviaApi.pbPromptType.Check
-                    .SubType = AlteviaApi.pbPromptSubType.Exemption
+                    .SubType = AlteviaApi.pbPromptSubType.pbPreTaxQuantity
                     .ValueType = AlteviaApi.pbPromptValueType._double
                     .DeftValue = 0
                     ' Each exemption is tied to 4050.

@@ -32,6 +32,18 @@ Public NotInheritable Class alteviaAR1502
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbAR
+        mTaxObjName = "Arkansas"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2015")
+        mImplementationDate = DateChange.ChangeDate("1-1-2015")
+        ' The Arkansas supplemental rate; InitWH copies it into DeftRate and the Flat % default.
+        mDeftSupRate = 0.07
+        mBonusRate = 0.07
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim TaxDef As New alteviaTaxDefinition
         Dim TT As alteviaTaxTable

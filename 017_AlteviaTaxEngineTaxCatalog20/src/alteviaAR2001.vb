@@ -25,6 +25,18 @@ Public NotInheritable Class alteviaAR2001
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbAR
+        mTaxObjName = "Arkansas"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2020")
+        mImplementationDate = DateChange.ChangeDate("3-1-2020")
+        ' The 2020 Arkansas supplemental rate (2020-B.6); InitWH copies it into DeftRate.
+        mDeftSupRate = 0.069
+        mBonusRate = 0.069
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim TaxDef As New alteviaTaxDefinition
         Dim TT As alteviaTaxTable

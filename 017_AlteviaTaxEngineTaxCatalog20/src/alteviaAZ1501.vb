@@ -25,6 +25,18 @@ Public NotInheritable Class alteviaAZ1501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbAZ
+        mTaxObjName = "Arizona"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2015")
+        mImplementationDate = DateChange.ChangeDate("1-1-2015")
+        ' The 2.7% default of the % of AGI list.
+        mDeftSupRate = 0.027
+        mBonusRate = 0.027
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim TaxDef As New alteviaTaxDefinition
         With TaxDef

@@ -38,6 +38,15 @@ Partial Public NotInheritable Class alteviaGA1901
         Init() 'shared overridable
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbGA
+        mTaxObjName = "Georgia"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2019")
+        mImplementationDate = DateChange.ChangeDate("1-1-2019")
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
 
         Dim pp, pank As alteviaPrompt
@@ -170,7 +179,7 @@ Partial Public NotInheritable Class alteviaGA1901
             pp = New alteviaPrompt
             With pp
                 .Desc = "Flat %"
-                .Type = pbPromptType.Number
+                .Type = pbPromptType.pbSuplemental
                 .ValueType = pbPromptValueType.Percent
                 .DeftValue = mDeftSupRate
                 .PromptWhen = pbPromptWhen.Never
@@ -183,7 +192,7 @@ Partial Public NotInheritable Class alteviaGA1901
             pp = New alteviaPrompt
             With pp
                 .Desc = "Added W/H"
-                .Type = pbPromptType.Amount
+                .Type = pbPromptType.pbAddedWh
                 .ValueType = pbPromptValueType.USD
                 .DeftValue = 0
             End With

@@ -36,6 +36,15 @@ Partial Public NotInheritable Class alteviaHI2001
         Init() 'shared overridable
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbHI
+        mTaxObjName = "Hawaii"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2020")
+        mImplementationDate = DateChange.ChangeDate("1-1-2020")
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
 
         Dim pn2, pn As alteviaPrompt
@@ -136,7 +145,7 @@ Partial Public NotInheritable Class alteviaHI2001
             pn2 = New alteviaPrompt
             With pn2
                 .Desc = "Flat %"
-                .Type = pbPromptType.Number
+                .Type = pbPromptType.pbSuplemental
                 .ValueType = pbPromptValueType.Percent
                 .DeftValue = mDeftSupRate
                 .PromptWhen = pbPromptWhen.Never
@@ -151,7 +160,7 @@ Partial Public NotInheritable Class alteviaHI2001
             pn2 = New alteviaPrompt
             With pn2
                 .Desc = "Added W/H"
-                .Type = pbPromptType.Amount
+                .Type = pbPromptType.pbAddedWh
                 .ValueType = pbPromptValueType.USD
                 .DeftValue = 0
             End With

@@ -102,7 +102,7 @@ Public NotInheritable Class alteviaIA2001
             Dim aP As New alteviaPrompt()
             aP.PickList = aPL
             aP.Desc = "Status"
-            aP.Type = pbPromptType.Tax
+            aP.Type = pbPromptType.pbMarital
             aP.ValueType = pbPromptValueType.Tax
             aP.DeftValue = "N"
             .UIPrompts.Add(aP)
@@ -128,7 +128,7 @@ Public NotInheritable Class alteviaIA2001
 
             aP = New alteviaPrompt()
             aP.Desc = "Flat %"
-            aP.Type = pbPromptType.Tax
+            aP.Type = pbPromptType.pbSuplemental
             aP.ValueType = pbPromptValueType.Percent
             aP.DeftValue = mDeftSupRate
             aP.PromptWhen = pbPromptWhen.Advanced

@@ -113,7 +113,7 @@ Public NotInheritable Class alteviaID1901
             Dim aP As New alteviaPrompt()
             aP.PickList = aPL
             aP.Desc = "Status"
-            aP.Type = pbPromptType.Tax
+            aP.Type = pbPromptType.pbMarital
             aP.ValueType = pbPromptValueType.Tax
             ' The default status must match a code in the pick list above.
             aP.DeftValue = "M"
@@ -138,7 +138,7 @@ Public NotInheritable Class alteviaID1901
 
             aP = New alteviaPrompt()
             aP.Desc = "Flat %"
-            aP.Type = pbPromptType.Tax
+            aP.Type = pbPromptType.pbSuplemental
             aP.ValueType = pbPromptValueType.Percent
             aP.DeftValue = mDeftSupRate
             aP.PromptWhen = pbPromptWhen.Advanced
@@ -292,14 +292,14 @@ Public NotInheritable Class alteviaID2001
             Dim aPL As New alteviaPickList()
             aPL.Add("S", "Single/HofH")
             aPL.Add("M", "Married")
-            aPL.Add("N", "NR-Alien", Code:="S")
+            aPL.Add("N", "NR-Alien", TaxTableKey:="S")
             aPL.Add("L", "L-Flat %")
             aPL.Add("X", "Exempt")
 
             Dim aP As New alteviaPrompt()
             aP.PickList = aPL
             aP.Desc = "Status"
-            aP.Type = pbPromptType.Tax
+            aP.Type = pbPromptType.pbMarital
             aP.ValueType = pbPromptValueType.Tax
             aP.DeftValue = "M"
             .UIPrompts.Add(aP)
@@ -324,7 +324,7 @@ Public NotInheritable Class alteviaID2001
 
             aP = New alteviaPrompt()
             aP.Desc = "Flat %"
-            aP.Type = pbPromptType.Tax
+            aP.Type = pbPromptType.pbSuplemental
             aP.ValueType = pbPromptValueType.Percent
             aP.DeftValue = mDeftSupRate
             aP.PromptWhen = pbPromptWhen.Advanced

@@ -145,7 +145,7 @@ Public NotInheritable Class alteviaIL2001
         lPrompt = New alteviaPrompt
         With lPrompt
             .Desc = "Added W/H"
-            .Type = pbPromptType.Numeric
+            .Type = pbPromptType.pbAddedWh
             .ValueType = pbPromptValueType.Numeric
             .DeftValue = 0
             lTaxDesc.UIPrompts.Add(lPrompt)

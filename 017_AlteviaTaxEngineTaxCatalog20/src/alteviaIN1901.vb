@@ -35,6 +35,18 @@ Partial Public NotInheritable Class alteviaIN1901
 
 	End Sub
 
+	Private Shared Sub Init()
+		mTaxObjId = pbTaxObjId.pbIN
+		mTaxObjName = "Indiana"
+		mEffectiveDate = DateChange.ChangeDate("1-1-2019")
+		mImplementationDate = DateChange.ChangeDate("1-1-2019")
+		' The 2019 Indiana rate; InitWH makes it the "N" bracket rate and the Flat % default.
+		mDeftSupRate = 0.0323
+		mBonusRate = 0.0323
+		InitWH()
+		InitOtherTaxes()
+	End Sub
+
     ''' <summary>
     ''' Prompt order matters. GetTaxableEarnings reads Per Allows as PromptValues(1) and Children as
     ''' PromptValues(2), so Status must stay first and these two must stay second and third.
@@ -127,7 +139,7 @@ Partial Public NotInheritable Class alteviaIN1901
         lPrompt = New alteviaPrompt
         With lPrompt
             .Desc = "Added W/H"
-            .Type = pbPromptType.Numeric
+            .Type = pbPromptType.pbAddedWh
             .ValueType = pbPromptValueType.Numeric
             .DeftValue = 0
             lTaxDesc.UIPrompts.Add(lPrompt)

@@ -36,7 +36,7 @@ Public NotInheritable Class alteviaKS1701
         mTaxObjId = pbTaxObjId.KS
         mTaxObjName = "Kansas"
         mEffectiveDate = ChangeDate("1-1-2017")
-        mEffectiveDate = ChangeDate("1-1-2017")
+        mImplementationDate = ChangeDate("1-1-2017")
 
 		' The supplemental default equals the top bracket rate, while bonuses use the middle rate.
 		' mBonusRateTip stays empty.
@@ -142,7 +142,7 @@ Public NotInheritable Class alteviaKS1701
         lPrompt = New alteviaPrompt
         With lPrompt
             .Desc = "Added W/H"
-            .Type = pbPromptType.Numeric
+            .Type = pbPromptType.pbAddedWh
             .ValueType = pbPromptValueType.Numeric
             .DeftValue = 0
             lTaxDesc.UIPrompts.Add(lPrompt)

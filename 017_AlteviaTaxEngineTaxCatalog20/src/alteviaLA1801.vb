@@ -29,6 +29,15 @@ Partial Public NotInheritable Class alteviaLA1801
         Return
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbLA
+        mTaxObjName = "Louisiana"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2018")
+        mImplementationDate = DateChange.ChangeDate("1-1-2018")
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         'Code Manager Generated for Catalog Maintenance; please carefully review: 9/10/2009 15:46:47
 
@@ -91,14 +100,14 @@ Partial Public NotInheritable Class alteviaLA1801
         StatusPrompt = New alteviaPrompt()
         StatusPrompt.PickList = Values
         StatusPrompt.Desc = "Status"
-        StatusPrompt.Type = pbPromptType.Field
+        StatusPrompt.Type = pbPromptType.pbMarital
         StatusPrompt.ValueType = pbPromptValueType.Character
         StatusPrompt.DeftValue = "M"
         EmpTaxDesc.UIPrompts.Add(StatusPrompt)
 
         Prompt = New alteviaPrompt
         Prompt.Desc = "Exemptions"
-        Prompt.Type = pbPromptType.Field
+        Prompt.Type = pbPromptType.pbAllowance
         Prompt.SubType = pbPromptSubType.SInt
         Prompt.ValueType = pbPromptValueType.Numeric
         Prompt.DeftValue = 0
@@ -113,7 +122,7 @@ Partial Public NotInheritable Class alteviaLA1801
 
         Prompt = New alteviaPrompt
         Prompt.Desc = "Flat %"
-        Prompt.Type = pbPromptType.Percent
+        Prompt.Type = pbPromptType.pbSuplemental
         Prompt.ValueType = pbPromptValueType.Percent
         Prompt.DeftValue = mDeftSupRate
         ' Shown only for status L, the one status that skips the bracket credit.

@@ -35,6 +35,18 @@ Public NotInheritable Class alteviaMO1901
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbMO
+        mTaxObjName = "Missouri"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2019")
+        mImplementationDate = DateChange.ChangeDate("1-1-2019")
+        ' The top bracket rate of the table in InitWH.
+        mDeftSupRate = 0.054
+        mBonusRate = 0.054
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
 
     ''' <summary>
     ''' Init must set mDeftSupRate before this runs, because both DeftRate and the Flat % prompt

@@ -35,6 +35,15 @@ Public NotInheritable Class alteviaMS1901
     Shared Sub New()
         Init()
     End Sub
+
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbMS
+        mTaxObjName = "Mississippi"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2019")
+        mImplementationDate = DateChange.ChangeDate("1-1-2019")
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     ''' <summary>
     ''' Init must set mDeftSupRate before this runs, because DeftRate and the Flat % default
     ''' both read it.

@@ -34,6 +34,15 @@ Public NotInheritable Class alteviaMS2001
         Init()
 
     End Sub
+
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbMS
+        mTaxObjName = "Mississippi"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2020")
+        mImplementationDate = DateChange.ChangeDate("1-11-2020")
+        InitWH()
+        InitOtherTaxes()
+    End Sub
     ''' <summary>
     ''' Init must set mDeftSupRate before this runs, because DeftRate and the Flat % default
     ''' both read it.

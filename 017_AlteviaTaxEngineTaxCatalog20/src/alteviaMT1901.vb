@@ -34,6 +34,18 @@ Public NotInheritable Class alteviaMT1901
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbMT
+        mTaxObjName = "Montana"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2019")
+        mImplementationDate = DateChange.ChangeDate("1-1-2019")
+        ' The Montana supplemental rate of 6%.
+        mDeftSupRate = 0.06
+        mBonusRate = 0.06
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
 
     ''' <summary>
     ''' Init must set mDeftSupRate before this runs, because DeftRate and the Flat % default

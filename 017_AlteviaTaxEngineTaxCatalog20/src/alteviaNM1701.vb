@@ -116,7 +116,7 @@ Public NotInheritable Class alteviaNM1701
 			newPrmpt.DeftValue = 0
 			' The amount tied to this prompt is mStdAllow, 4,050.
 			newPrmpt.AssocValue = mStdAllow
-			newPrmpt.PromptWhen = pbPromptWhen.Calculation
+			newPrmpt.PromptWhen = pbPromptWhen.pbHideWhenValue
 			newPrmpt.DependentsOnPrompt = newStatusPrmpt
 			' Ties this prompt to the status values X and L, while the Flat % prompt below is tied
 			' to L alone.
@@ -129,7 +129,7 @@ Public NotInheritable Class alteviaNM1701
 			newPrmpt.Type = pbPromptType.TaxRate
 			newPrmpt.ValueType = pbPromptValueType.PromptPercent
 			newPrmpt.DeftValue = mDeftSupRate
-			newPrmpt.PromptWhen = pbPromptWhen.Calculation
+			newPrmpt.PromptWhen = pbPromptWhen.pbHideWhenNotValue
 			newPrmpt.DependentsOnPrompt = newStatusPrmpt
 			newPrmpt.DependentsOnValuesArray = New ArrayList(1)
 			newPrmpt.DependentsOnValuesArray.Add("L")
@@ -155,7 +155,7 @@ Public NotInheritable Class alteviaNM1701
 			.ShortName = "WrkComp Fee"
 			.LongName = "Workers Comp Assessment Fee"
 			.TaxDefinitions = New alteviaTaxDefinitions
-			.TaxType = pbTaxType.Other
+			.TaxType = pbTaxType.pbOtherEntityTax
 			'Prompt
 			newPrmpt = New alteviaPrompt
 			newPrmpt.Tip = .LongName & vbCrLf

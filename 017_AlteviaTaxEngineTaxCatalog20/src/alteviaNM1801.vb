@@ -116,7 +116,7 @@ Public NotInheritable Class alteviaNM1801
 			newPrmpt.DeftValue = 0
 			' The amount tied to this prompt is mStdAllow, 4,150.
 			newPrmpt.AssocValue = mStdAllow
-			newPrmpt.PromptWhen = pbPromptWhen.Calculation
+			newPrmpt.PromptWhen = pbPromptWhen.pbHideWhenValue
 			newPrmpt.DependentsOnPrompt = newStatusPrmpt
 			' Tied to the status values X and L, while Flat % below depends on L only.
 			newPrmpt.DependentsOnValuesArray = New ArrayList(2)
@@ -129,7 +129,7 @@ Public NotInheritable Class alteviaNM1801
 			newPrmpt.ValueType = pbPromptValueType.PromptPercent
 			' The default flat rate equals the top bracket rate of 4.9%.
 			newPrmpt.DeftValue = mDeftSupRate
-			newPrmpt.PromptWhen = pbPromptWhen.Calculation
+			newPrmpt.PromptWhen = pbPromptWhen.pbHideWhenNotValue
 			newPrmpt.DependentsOnPrompt = newStatusPrmpt
 			newPrmpt.DependentsOnValuesArray = New ArrayList(1)
 			newPrmpt.DependentsOnValuesArray.Add("L")
@@ -155,7 +155,7 @@ Public NotInheritable Class alteviaNM1801
 			.ShortName = "WrkComp Fee"
 			.LongName = "Workers Comp Assessment Fee"
 			.TaxDefinitions = New alteviaTaxDefinitions
-			.TaxType = pbTaxType.Other
+			.TaxType = pbTaxType.pbOtherEntityTax
 			'Prompt
 			newPrmpt = New alteviaPrompt
 			newPrmpt.Tip = .LongName & vbCrLf

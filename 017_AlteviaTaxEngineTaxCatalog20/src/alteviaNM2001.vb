@@ -115,7 +115,7 @@ Public NotInheritable Class alteviaNM2001
 			newPrmpt.Type = pbPromptType.TaxRate
 			newPrmpt.ValueType = pbPromptValueType.PromptPercent
 			newPrmpt.DeftValue = mDeftSupRate
-			newPrmpt.PromptWhen = pbPromptWhen.Calculation
+			newPrmpt.PromptWhen = pbPromptWhen.pbHideWhenNotValue
 			' Tied to the status value L only.
 			newPrmpt.DependentsOnPrompt = newStatusPrmpt
 			newPrmpt.DependentsOnValuesArray = New ArrayList(1)
@@ -142,7 +142,7 @@ Public NotInheritable Class alteviaNM2001
 			.ShortName = "WrkComp Fee"
 			.LongName = "Workers Comp Assessment Fee"
 			.TaxDefinitions = New alteviaTaxDefinitions
-			.TaxType = pbTaxType.Other
+			.TaxType = pbTaxType.pbOtherEntityTax
 			'Prompt
 			newPrmpt = New alteviaPrompt
 			newPrmpt.Tip = .LongName & vbCrLf

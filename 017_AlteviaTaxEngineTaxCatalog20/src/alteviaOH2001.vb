@@ -27,12 +27,24 @@ Partial Public NotInheritable Class alteviaOH2001
       Call Init()
    End Sub
 
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.pbOH
+      mTaxObjName = "Ohio"
+      mEffectiveDate = DateChange.ChangeDate("1-1-2020")
+      mImplementationDate = DateChange.ChangeDate("1-1-2020")
+      ' The Ohio supplemental rate of 3.5%.
+      mDeftSupRate = 0.035
+      mBonusRate = 0.035
+      InitWH()
+      InitOtherTaxes()
+   End Sub
+
    Private Shared Sub InitWH()
       '-------------------------------------------------------------
       'Withholding Tax
       '-------------------------------------------------------------
       Dim WH As New alteviaTaxDefinition
-      WH.TaxRateType = pbTaxRateType.TaxTable
+      WH.TaxRateType = pbTaxRateType.pbStepRateTax
       WH.Name = "W/H"
       WH.ReqWholeDollarRound = False
       WH.DeftRate = mDeftSupRate

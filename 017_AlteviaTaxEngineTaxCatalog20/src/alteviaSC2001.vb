@@ -28,6 +28,18 @@ Partial Public NotInheritable Class alteviaSC2001
         Call Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbInterfaces2.pbTaxObjId.pbSC
+        mTaxObjName = "South Carolina"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2020")
+        mImplementationDate = DateChange.ChangeDate("1-1-2020")
+        ' The top bracket rate of the table in InitWH.
+        mDeftSupRate = 0.07
+        mBonusRate = 0.07
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim TaxDefinition As New Altevia.TaxEngine.TaxObjects.alteviaTaxDefinition
         Dim UIPrompt As Altevia.TaxEngine.TaxObjects.alteviaPrompt

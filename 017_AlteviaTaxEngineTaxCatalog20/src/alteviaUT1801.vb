@@ -20,6 +20,18 @@ Partial Public NotInheritable Class alteviaUT1801
         Call Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbInterfaces2.pbTaxObjId.pbUT
+        mTaxObjName = "Utah"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2018")
+        mImplementationDate = DateChange.ChangeDate("1-1-2018")
+        ' The flat 4.95% of both tables in InitWH.
+        mDeftSupRate = 0.0495
+        mBonusRate = 0.0495
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim TaxDefinition As New Altevia.TaxEngine.TaxObjects.alteviaTaxDefinition
         Dim UIPrompt As Altevia.TaxEngine.TaxObjects.alteviaPrompt

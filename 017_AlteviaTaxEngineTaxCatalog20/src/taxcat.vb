@@ -22,6 +22,18 @@ Partial Public NotInheritable Class alteviaWI1501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbWI
+        mTaxObjName = "Wisconsin"
+        mEffectiveDate = ChangeDate("1-1-2015")
+        mImplementationDate = ChangeDate("1-1-2015")
+        ' CalcEmployeeAeicCredit reads the federal credit from mFedTaxObj.
+        mFedTaxAmtsNeeded = True
+        InitWH()
+        InitAeic()
+        InitOtherTaxes()
+    End Sub
+
     Private Const mStdAllow As Double = 22
 
     Private Shared Sub InitWH()
@@ -262,6 +274,8 @@ End Class
 
 
 #Region " WV 2016-01 "
+' alteviaWV1601 is built in part 005 (TaxCatalog21, 005_AlteviaTaxEngineTaxCatalog21/src/alteviaWV1601.vb).
+#If False Then
 'added 33282 Changes
 Partial Public NotInheritable Class alteviaWV1601
     Inherits alteviaTaxObject
@@ -523,10 +537,13 @@ Partial Public NotInheritable Class alteviaWV1601
     End Function
 
 End Class
+#End If
 #End Region
 
 
 #Region " WY 20070101 "
+' alteviaWY0701 is built in part 019 (TaxCatalog25, 019_AlteviaTaxEngineTaxCatalog25/src/alteviaWY0701.vb).
+#If False Then
 ''' <summary>
 ''' InitWH and InitOtherTaxes are empty, so both description collections stay empty and
 ''' instances carry no taxes.
@@ -579,4 +596,5 @@ Public NotInheritable Class alteviaWY0701
     End Sub
 End Class
 
+#End If
 #End Region
