@@ -226,7 +226,7 @@ Public Enum pbTaxObjId  'US Jurisdiction indexes
     NM = pbNM
     NM_Form_PIT_1_1401 = pbNM
     NoAddOn = pbNoTaxObj
-    NONE = pbFED
+    None = pbFED
     NorthCarolina = pbNC
     NorthDakota = pbND
     NoTaxObj = pbNoTaxObj
@@ -772,7 +772,7 @@ Public Enum pbPreTaxType
     PreTax125AmtPost = Plan125
     PreTax125PctPost = Plan125
     PreTax401 = Plan401k
-    Pretax401K = Plan401k
+    PreTax401k = Plan401k
     PreTax401kAmt = Plan401k
     PreTax401kPct = Plan401k
     PreTaxBasic = Plan401k
@@ -1261,6 +1261,7 @@ Public Enum pbPromptValueType
   Num = pbInteger
   Number = pbInteger
   NumberType = pbDouble
+  Numeric = pbDouble
   Numeric0 = pbInteger
   Numeric2 = pbDouble
   Numeric2Digit = pbDouble
@@ -1280,7 +1281,7 @@ Public Enum pbPromptValueType
   pbPvtString = pbString
   Pct = pbRate
   PctRate = pbRate
-  per = pbRate
+  Per = pbRate
   Percent = pbRate
   Percentage = pbRate
   PercentType = pbRate
