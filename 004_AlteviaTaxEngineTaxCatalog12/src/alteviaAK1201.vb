@@ -80,7 +80,7 @@ Public NotInheritable Class alteviaAK1201
     EmpTaxDec.LongName = "Unemployment Compensation Fund"
     EmpTaxDec.TaxDefinitions = New alteviaTaxDefinitions
     EmpTaxDec.TaxDefinitions.Add(EmpTaxDef)
-    EmpTaxDec.TaxType = pbTaxType.Other
+    EmpTaxDec.TaxType = pbTaxType.pbOtherEntityTax
     mEmpTaxDecs.Add(EmpTaxDec)
 
   End Sub

@@ -91,7 +91,7 @@ Private Shared Sub InitWH() 'equation
   tPrompt1.Desc = "% of AGI"
   tPrompt1.DeftValue = "0.027"
   tPrompt1.ValueType = pbPromptValueType.String
-  tPrompt1.Type = pbPromptType.Options
+  tPrompt1.Type = pbPromptType.pbAmount
   tPrompt1.PromptWhen = pbPromptWhen.DependentsOnValues
   tPrompt1.DependentsOnPrompt = tPrompt2
   tPrompt1.DependentsOnValuesArray = New System.Collections.ArrayList(1)

@@ -206,8 +206,8 @@ Public NotInheritable Class alteviaFed1201
         SSDef.TaxTables = New alteviaTaxTables
         SSDef.Name = "SS"
         SSDef.PreTaxRec = New alteviaPreTaxRecognizer(True)
-        ' Unlike W/H, Section 125 plans are not treated as pre-tax for Social Security.
-        SSDef.PreTaxRec.RecognizePlan(pbPreTaxType.Section125) = False
+        ' Unlike W/H, 401(k) deferrals are not treated as pre-tax for Social Security.
+        SSDef.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401k) = False
         SSDef.TaxRateType = pbTaxRateType.Regressive
         TaxTbl = SSDef.TaxTables.Add("SS")
         ' Above the wage cap the tax stays at 4624.2 with no further rate; below it, 50000 of
@@ -231,9 +231,9 @@ Public NotInheritable Class alteviaFed1201
         MCDef.TaxTables = New alteviaTaxTables
         MCDef.Name = "MC"
         MCDef.PreTaxRec = New alteviaPreTaxRecognizer(True)
-        ' Section 125 plans are not treated as pre-tax for Medicare either, as with Social
+        ' 401(k) deferrals are not treated as pre-tax for Medicare either, as with Social
         ' Security.
-        MCDef.PreTaxRec.RecognizePlan(pbPreTaxType.Section125) = False
+        MCDef.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401k) = False
         MCDef.TaxRateType = pbTaxRateType.Flat
         TaxTbl = MCDef.TaxTables.Add("MC")
         TaxTbl.Add(0, 0, mFedMCRate)
@@ -291,7 +291,7 @@ Public NotInheritable Class alteviaFed1201
             If PL.Code = "M" Then MaxEarn = MaxEarnM Else MaxEarn = MaxEarnS
             If .YearToDateEarnings >= MaxEarn Then .Tax = 0 : Return
             ' Uses the W/H definition's pre-tax recognizer.
-            Dim AEICEarn As Double = mEarningsWrapper.TaxableEarnings(0, 7, mEmpTaxDecs.Item(0).TaxDefinitions.Item(0).PreTaxRec)
+            Dim AEICEarn As Double = mEarningsWrapper.TaxableEarnings(0, 7, mEmpTaxDecs(0).TaxDefinitions.Item(0).PreTaxRec)
             ' A negative amount is computed on its magnitude, and the sign is restored at the end.
             If AEICEarn < 0 Then AEICEarn = -1 * AEICEarn : Neg = True
             AEICEarn = Annualize(AEICEarn)
@@ -323,13 +323,13 @@ Public NotInheritable Class alteviaFed1201
             If .Locked Then _
                 Desc = String.Format("Credit is locked at {0:C}", .Tax) : .CalcDesc.Add(Desc) : Return
             Dim PL As alteviaCodeDescPair
-            PL = .TaxDescription.UIPrompts.Item(mEmpTaxes(0).TaxDescription.MaritalIndex).PickList.Item(mEmpTaxes.Item(0).SelectedStatus)
+            PL = mEmpTaxes(0).TaxDescription.UIPrompts.Item(mEmpTaxes(0).TaxDescription.MaritalIndex).PickList.Item(mEmpTaxes.Item(0).SelectedStatus)
             Dim MaxEarn As Double
             If PL.Code = "M" Then MaxEarn = MaxEarnM Else MaxEarn = MaxEarnS
             Desc = String.Format("AEIC Maximum wage base is {0:C}", MaxEarn) : .CalcDesc.Add(Desc)
             If .YearToDateEarnings >= MaxEarn Then _
                 Desc = String.Format("YTD earnings of {0:C} exceed max wage base, Credit is $0.00", .YearToDateEarnings) : .CalcDesc.Add(Desc) : .Tax = 0 : Return
-            Dim AEICEarn As Double = mEarningsWrapper.TaxableEarnings(0, 7, mEmpTaxDecs.Item(0).TaxDefinitions.Item(0).PreTaxRec)
+            Dim AEICEarn As Double = mEarningsWrapper.TaxableEarnings(0, 7, mEmpTaxDecs(0).TaxDefinitions.Item(0).PreTaxRec)
             If AEICEarn < 0 Then
                 Neg = True : AEICEarn = -1 * AEICEarn : Desc = "Taxable earnings is negative, reversing sign" : .CalcDesc.Add(Desc)
             End If
@@ -426,12 +426,12 @@ Public NotInheritable Class alteviaFed1201
             Return mMaxSSTax
         End Get
     End Property
-    Public ReadOnly Property AEICMaxWageM() As Double
+    Public ReadOnly Property AEICMaxWageM() As Double Implements IFedTaxObj.AEICMaxWageM
         Get
             Return mAEICMaxWageM
         End Get
     End Property
-    Public ReadOnly Property AEICMaxWageS() As Double
+    Public ReadOnly Property AEICMaxWageS() As Double Implements IFedTaxObj.AEICMaxWageS
         Get
             Return mAEICMaxWageS
         End Get

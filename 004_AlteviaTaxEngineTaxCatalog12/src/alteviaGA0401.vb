@@ -151,7 +151,7 @@ Public NotInheritable Class alteviaGA0401
             thePrompt = New alteviaPrompt
             thePrompt.Desc = "Personal"
             thePrompt.Type = pbInterfaces2.pbPromptType.TextReadOnly
-            thePrompt.SubType = pbInterfaces2.pbPromptSubType.Exemption
+            thePrompt.SubType = pbInterfaces2.pbPromptSubType.pbPreTaxQuantity
             thePrompt.ValueType = pbInterfaces2.pbPromptValueType.NonNegative
             thePrompt.AssocValue = mPerAllow
             thePrompt.PromptWhen = pbInterfaces2.pbPromptWhen.ValueChangeOrNew
@@ -166,7 +166,7 @@ Public NotInheritable Class alteviaGA0401
             thePrompt = New alteviaPrompt
             thePrompt.Desc = "Dependents"
             thePrompt.Type = pbInterfaces2.pbPromptType.TextReadOnly
-            thePrompt.SubType = pbInterfaces2.pbPromptSubType.Exemption
+            thePrompt.SubType = pbInterfaces2.pbPromptSubType.pbPreTaxQuantity
             thePrompt.ValueType = pbInterfaces2.pbPromptValueType.NonNegative
             thePrompt.AssocValue = mDepAllow
             thePrompt.PromptWhen = pbInterfaces2.pbPromptWhen.ValueChangeOrNew

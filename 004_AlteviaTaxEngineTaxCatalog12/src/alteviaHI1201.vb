@@ -149,7 +149,7 @@ Public NotInheritable Class alteviaHI1201
             thePrompt = New alteviaPrompt
             thePrompt.Desc = "Exemptions"
             thePrompt.Type = pbInterfaces2.pbPromptType.TextReadOnly
-            thePrompt.SubType = pbInterfaces2.pbPromptSubType.Exemption
+            thePrompt.SubType = pbInterfaces2.pbPromptSubType.pbPreTaxQuantity
             thePrompt.ValueType = pbInterfaces2.pbPromptValueType.NonNegative
             thePrompt.DeftValue = 0
             thePrompt.AssocValue = mStdAllow

@@ -130,7 +130,7 @@ Public NotInheritable Class alteviaIN1101
                     .Type = pbInterfaces2.pbPromptType.Rate
                     .ValueType = pbInterfaces2.pbPromptValueType.Percent
                     .DeftValue = mDeftSupRate
-                    .PromptWhen = pbInterfaces2.pbPromptWhen.Setup
+                    .PromptWhen = pbInterfaces2.pbPromptWhen.pbHideWhenNotValue
                     .DependentsOnPrompt = gnStatPr
                     .DependentsOnValuesArray = New System.Collections.ArrayList(1)
                     .DependentsOnValuesArray.Add("L")
@@ -160,7 +160,7 @@ Public NotInheritable Class alteviaIN1101
 
         Dim d As TaxObjects.alteviaTaxDescription = New TaxObjects.alteviaTaxDescription
         With d
-            .ExcludeCode = pbInterfaces2.pbExclude.AEIC
+            .ExcludeCode = pbInterfaces2.pbExclude.StAeic
             .ShortName = "AEIC"
             mEmpTaxDecs.Add(d)
             .LongName = "Advanced Earned Income Credit"
@@ -211,7 +211,7 @@ Public NotInheritable Class alteviaIN1101
             lp.Type = pbInterfaces2.pbPromptType.TaxAmount
             lp.ValueType = pbInterfaces2.pbPromptValueType.Percent
             lp.DeftValue = 0.0
-            lp.PromptWhen = pbInterfaces2.pbPromptWhen.Setup
+            lp.PromptWhen = pbInterfaces2.pbPromptWhen.pbHideWhenNotValue
             lp.DependentsOnPrompt = otherPr
             lp.DependentsOnValuesArray = New System.Collections.ArrayList(1)
             lp.DependentsOnValuesArray.Add("<Other>")

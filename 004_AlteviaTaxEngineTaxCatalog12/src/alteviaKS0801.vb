@@ -121,7 +121,7 @@ Public NotInheritable Class alteviaKS0801
                     .Type = pbInterfaces2.pbPromptType.Rate
                     .ValueType = pbInterfaces2.pbPromptValueType.Percent
                     .DeftValue = mDeftSupRate
-                    .PromptWhen = pbInterfaces2.pbPromptWhen.Setup
+                    .PromptWhen = pbInterfaces2.pbPromptWhen.pbHideWhenNotValue
                     .DependentsOnPrompt = gnStatPr
                     .DependentsOnValuesArray = New System.Collections.ArrayList(1)
                     .DependentsOnValuesArray.Add("L")

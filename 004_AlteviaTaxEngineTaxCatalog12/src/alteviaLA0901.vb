@@ -151,9 +151,9 @@ Public NotInheritable Class alteviaLA0901
             ' this prompt must stay second in UIPrompts. Only S and M enable it, and status 0
             ' forces the allowance to zero anyway.
             aPrompt.Desc = "Exemptions"
-            aPrompt.Type = pbPromptType.TextBox
+            aPrompt.Type = pbPromptType.pbAllowance
             aPrompt.SubType = pbPromptSubType.MaxTotal
-            aPrompt.ValueType = pbPromptValueType.Int32
+            aPrompt.ValueType = pbPromptValueType.pbInteger
             aPrompt.DeftValue = 0
             aPrompt.AssocValue = mStdAllow
             aPrompt.PromptWhen = pbPromptWhen.Enabled

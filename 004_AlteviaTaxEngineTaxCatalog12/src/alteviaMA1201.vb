@@ -182,7 +182,7 @@ Public NotInheritable Class alteviaMA1201
         Dim ExemptionsPr As New alteviaPrompt
 
         ExemptionsPr.Desc = "Exemptions"  '  this prompt doesn't show
-        ExemptionsPr.Type = pbPromptType.Amount
+        ExemptionsPr.Type = pbPromptType.pbAllowance
         ExemptionsPr.SubType = pbPromptSubType.Exemptions
         ExemptionsPr.ValueType = pbPromptValueType.double
         ExemptionsPr.AssocValue = mStdAllow
@@ -199,7 +199,7 @@ Public NotInheritable Class alteviaMA1201
         Dim BlindPr As New alteviaPrompt
 
         BlindPr.Desc = "Blind"
-        BlindPr.Type = pbPromptType.Amount
+        BlindPr.Type = pbPromptType.pbAllowance
         BlindPr.SubType = pbPromptSubType.Exemptions
         BlindPr.ValueType = pbPromptValueType.double
         BlindPr.AssocValue = mBlindAllow
@@ -253,8 +253,8 @@ Public NotInheritable Class alteviaMA1201
 
         AddedWHPr.Desc = "Added W/H"
         AddedWHPr.Type = pbPromptType.Value
-        ' Added W/H is an int32 value, so only whole-dollar amounts can be entered.
-        AddedWHPr.ValueType = pbPromptValueType.int32
+        ' Added W/H is a Double amount; the added tax reads the value only as a Double.
+        AddedWHPr.ValueType = pbPromptValueType.pbDouble
         AddedWHPr.DeftValue = 0
         NewTaxItem.UIPrompts.Add(AddedWHPr)
 
@@ -564,6 +564,7 @@ Public NotInheritable Class alteviaMA1201
                     AmtToExemptFromWages = MAHeadDed
                     CalcLine = String.Format("Standard Exemption for HofH and claiming 0 exemptions is {0:C}", AmtToExemptFromWages)
                 Else
+                    AmtToExemptFromWages = 0.0
                     CalcLine = String.Format("Standard Exemption when claiming 0 exemptions is {0:C}", AmtToExemptFromWages)
                 End If
                 .CalcDesc.Add(CalcLine)

@@ -119,7 +119,7 @@ Public NotInheritable Class alteviaMD1101
     TD2.UIPrompts.Add(Prmt)
     Prmt = New alteviaPrompt
     Prmt.Desc = "Flat %"
-    Prmt.Type = pbPromptType.Number
+    Prmt.Type = pbPromptType.pbSuplemental
     Prmt.ValueType = pbPromptValueType.Percent
     Prmt.DeftValue = mDeftSupRate
     Prmt.PromptWhen = pbPromptWhen.DependentsOnValue
@@ -159,7 +159,7 @@ Public NotInheritable Class alteviaMD1101
     mEmpTaxDecs.Add(TD)
 
     'county taxes use the pre tax rules of the W/H definition
-    Dim Preem As alteviaPreTaxRecognizer = mEmpTaxDecs.Item(0).TaxDefinitions.Item(0).PreTaxRec
+    Dim Preem As alteviaPreTaxRecognizer = mEmpTaxDecs(0).TaxDefinitions.Item(0).PreTaxRec
 
     TD2 = New alteviaTaxDefinition
     TT = TD2.TaxTables.Add("")

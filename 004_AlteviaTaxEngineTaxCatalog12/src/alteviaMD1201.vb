@@ -193,7 +193,7 @@ Public NotInheritable Class alteviaMD1201
             Dim Prompt As New alteviaPrompt
             With Prompt
                 .Desc = TaxDesc.ShortName
-                .Type = pbPromptType.Choice
+                .Type = pbPromptType.pbPickLocality
                 .ValueType = pbPromptValueType.String
                 ' This default matches the Name of the zero-rate "None" definition added first
                 ' below.

@@ -165,7 +165,7 @@ Public NotInheritable Class alteviaMO1101
 
 		Prompt = New alteviaPrompt
 		Prompt.Desc = TaxDesc.ShortName
-		Prompt.Type = pbPromptType.List
+		Prompt.Type = pbPromptType.pbPickLocality
 		Prompt.ValueType = pbPromptValueType.AlphaCode
 		' The default must match the name of the zero-rate "None" definition below.
 		Prompt.DeftValue = "None"
@@ -175,7 +175,7 @@ Public NotInheritable Class alteviaMO1101
 		'===TaxDefinitions===
 		'Addtl PreTaxers can be added 
 
-		PTR = mEmpTaxDecs.Item(0).TaxDefinitions.Item(0).PreTaxRec
+		PTR = mEmpTaxDecs(0).TaxDefinitions.Item(0).PreTaxRec
 		td = New alteviaTaxDefinition
 		tt = td.TaxTables.Add("") ' tt is the same as TaxBrackets for Rate  brackets, like Oregon FLIT 
 		td.Name = "None"

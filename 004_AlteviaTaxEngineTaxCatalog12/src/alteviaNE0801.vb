@@ -228,7 +228,7 @@ Public NotInheritable Class alteviaNE0801
         MyBase.TaxCalc(TheTax)
         With TheTax
             Dim uiPromptStatus As IPrompt = .TaxDescription.UIPrompts(.TaxDescription.MaritalIndex)
-            Dim pcStatus As alteviaCodeDescPair = uiPromptStatus.PickList(.SelectedStatus)
+            Dim pcStatus As alteviaCodeDescPair = uiPromptStatus.PickList.Item(.SelectedStatus)
             Dim TaxTable As alteviaTaxTable
             Dim TaxableEarnings As Double
             Dim TaxBracket As alteviaTaxBracket
@@ -300,7 +300,7 @@ Public NotInheritable Class alteviaNE0801
         MyBase.TaxCalcDesc(TheTax)
         With TheTax
             Dim uiPromptStatus As IPrompt = .TaxDescription.UIPrompts(.TaxDescription.MaritalIndex)
-            Dim pcStatus As alteviaCodeDescPair = uiPromptStatus.PickList(.SelectedStatus)
+            Dim pcStatus As alteviaCodeDescPair = uiPromptStatus.PickList.Item(.SelectedStatus)
             Dim TaxTable As alteviaTaxTable
             Dim TaxableEarnings As Double
             Dim TaxBracket As alteviaTaxBracket

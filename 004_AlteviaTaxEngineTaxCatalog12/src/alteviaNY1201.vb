@@ -163,7 +163,7 @@ Public NotInheritable Class alteviaNY1201
 
     prompt = New alteviaPrompt
     prompt.Desc = "Added W/H"
-    prompt.Type = pbPromptType.Amt
+    prompt.Type = pbPromptType.pbAddedWh
     prompt.ValueType = pbPromptValueType.ADTDTP
     prompt.DeftValue = 0
     Call Tax.UIPrompts.Add(prompt)
@@ -199,7 +199,7 @@ Public NotInheritable Class alteviaNY1201
     TaxDesc.TaxType = pbTaxType.Local_SupplementalTaxOnWithholding
     textPrompt = New alteviaPrompt
     textPrompt.Desc = "SDI %"
-    textPrompt.Type = pbPromptType.TextBox
+    textPrompt.Type = pbPromptType.pbRate
     textPrompt.ValueType = pbPromptValueType.Rate
     textPrompt.DeftValue = mSdiRate
     Call TaxDesc.UIPrompts.Add(textPrompt)
@@ -326,7 +326,7 @@ Public NotInheritable Class alteviaNY1201
     'City/Yonkers FlatPercent
     prompt = New alteviaPrompt
     prompt.Desc = "City Flat%"
-    prompt.Type = pbPromptType.TextBox
+    prompt.Type = pbPromptType.pbSuplemental
     prompt.ValueType = pbPromptValueType.Rate
     prompt.DeftValue = mYonkersNRDeftSupRate
     prompt.PromptWhen = pbPromptWhen.DependentsOn
@@ -337,7 +337,7 @@ Public NotInheritable Class alteviaNY1201
     'Added WH
     prompt = New alteviaPrompt
     prompt.Desc = "Cty Ad'd W/H"
-    prompt.Type = pbPromptType.Amt
+    prompt.Type = pbPromptType.pbAddedWh
     prompt.ValueType = pbPromptValueType.ADTDTP
     prompt.DeftValue = 0
     ' Added city withholding is hidden when no city is chosen, and the calculation zeroes it in

@@ -376,7 +376,7 @@ Public NotInheritable Class alteviaOR1201
             .LongName = "Workers Benefit Fund"
             .TaxDefinitions = New alteviaTaxDefinitions
             .TaxDefinitions.Add(WBFDef)
-            .TaxType = pbTaxType.Other
+            .TaxType = pbTaxType.pbOtherEntityTax
             mEmpTaxDecs.Add(WBFDesc)
 
             'Work Hours

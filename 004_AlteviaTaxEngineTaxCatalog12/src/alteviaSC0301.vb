@@ -90,19 +90,19 @@ Public NotInheritable class alteviaSC0301
            FT6.Add("X", "Exempt")
            FT9.PickList = FT6
            FT9.Desc = "Status"
-           FT9.Type = PromptType.PickList
+           FT9.Type = pbPromptType.PickList
            FT9.ValueType = pbInterfaces2.pbPromptValueType.Other
            FT9.DeftValue = "N"
            FT5.UIPrompts.Add(FT9)
 
            FT8 = New taxObjects.alteviaPrompt
            FT8.Desc = "Exemptions"
-           FT8.Type = pbInterfaces2.pbPromptType.TextBox
+           FT8.Type = pbInterfaces2.pbPromptType.pbAllowance
            FT8.SubType = pbInterfaces2.pbPromptSubType.Allowance
            FT8.ValueType = pbInterfaces2.pbPromptValueType.Integer
            FT8.DeftValue = 0
            FT8.AssocValue = mStdAllow
-           FT8.PromptWhen = PromptWhenType.Employee
+           FT8.PromptWhen = pbPromptWhen.Employee
            FT8.DependentsOnPrompt = FT9
            FT8.DependentsOnValuesArray = New ArrayList(2)
            FT8.DependentsOnValuesArray.Add("X")
@@ -117,7 +117,7 @@ Public NotInheritable class alteviaSC0301
            FT8.Type = pbInterfaces2.pbPromptType.Percent
            FT8.ValueType = pbInterfaces2.pbPromptValueType.Decimal
            FT8.DeftValue = mDeftSupRate
-           FT8.PromptWhen = PromptWhenType.Employer
+           FT8.PromptWhen = pbPromptWhen.Employer
            FT8.DependentsOnPrompt = FT9
            FT8.DependentsOnValuesArray = New ArrayList(1)
            FT8.DependentsOnValuesArray.Add("L")
