@@ -221,7 +221,7 @@ Public NotInheritable Class alteviaCA2501
       aPrompt = New alteviaPrompt
       With aPrompt
         .Desc = "Per Allows"
-        .Type = pbInterfaces2.pbPromptType.Amount
+        .Type = pbInterfaces2.pbPromptType.pbAllowance
         .SubType = pbInterfaces2.pbPromptSubType.Dollar
         .ValueType = pbInterfaces2.pbPromptValueType.Double
         .AssocValue = mCACredit
@@ -237,7 +237,7 @@ Public NotInheritable Class alteviaCA2501
       aPrompt = New alteviaPrompt
       With aPrompt
         .Desc = "Added Allows"
-        .Type = pbInterfaces2.pbPromptType.Amount
+        .Type = pbInterfaces2.pbPromptType.pbAllowance
         .SubType = pbInterfaces2.pbPromptSubType.Supplement
         .ValueType = pbInterfaces2.pbPromptValueType.Double
         .AssocValue = mCAAddedAllow
@@ -309,7 +309,7 @@ Public NotInheritable Class alteviaCA2501
       .PreTaxRec.RecognizePlan(pbInterfaces2.pbPreTaxType.PNCPP) = True
       .PreTaxRec.RecognizePlan(pbInterfaces2.pbPreTaxType.PS) = True
       .PreTaxRec.RecognizePlan(pbInterfaces2.pbPreTaxType.PT6) = True
-      .TaxRateType = pbInterfaces2.pbTaxRateType.SingleFreeTbl
+      .TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       aTable = .TaxTables.Add(pbInterfaces2.TblLookup.SDI)
       ' There is one row from 0 and no cap row, so every SDI wage dollar is taxed at mSdiRate:
       ' 1000 × 1.2% = 12.
@@ -318,7 +318,7 @@ Public NotInheritable Class alteviaCA2501
 
     TheTaxDesc = New alteviaTaxDescription
     With TheTaxDesc
-      .ExcludeCode = pbInterfaces2.pbExclude.W4
+      .ExcludeCode = pbInterfaces2.pbExclude.StLocal1
       .ShortName = "SDI"
       .LongName = "Disability Insurance"
       .TaxDefinitions = New alteviaTaxDefinitions

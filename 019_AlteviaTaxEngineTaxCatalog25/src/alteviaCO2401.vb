@@ -177,7 +177,7 @@ Public NotInheritable Class alteviaCO2401
       aPrompt = New alteviaPrompt
       With aPrompt
         .Desc = "$Allow 0004(2a)"
-        .Type = pbInterfaces2.pbPromptType.Amount
+        .Type = pbInterfaces2.pbPromptType.pbAllowance
         .SubType = pbInterfaces2.pbPromptSubType.Std
         .ValueType = pbInterfaces2.pbPromptValueType.Integer
         .DeftValue = 0
@@ -244,7 +244,7 @@ Public NotInheritable Class alteviaCO2401
 
     'Denver occupational privilege tax employee
     With TheOccupTaxDesc
-      .ExcludeCode = pbInterfaces2.pbExclude.W4
+      .ExcludeCode = pbInterfaces2.pbExclude.StLocal1
       .ShortName = "Occup Priv Tx"
       .LongName = "Occupational Privilege Tax"
       .TaxDefinitions = New alteviaTaxDefinitions
@@ -334,7 +334,7 @@ Public NotInheritable Class alteviaCO2401
     With TheTaxDefinition
       .Name = "PFL"
       .PreTaxRec = New alteviaPreTaxRecognizer(False)
-      .TaxRateType = pbInterfaces2.pbTaxRateType.SingleFreeTbl
+      .TaxRateType = pbInterfaces2.pbTaxRateType.pbTaxWithMax
       aTable = .TaxTables.Add(pbInterfaces2.TblLookup.PFL)
       ' The rows are read from the top. At the cap the tax stays at 758.70 with a 0 rate, and
       ' below it 0.45% applies. Example: 100000 gives 450, and 200000 gives 758.70.

@@ -37,6 +37,27 @@ Partial Public NotInheritable Class alteviaCO2409
    ''' </summary>
    Private Const mMaxFplTax As Double = 1517.4
 
+   ''' <summary>
+   ''' Selector25 returns this class for an implementation date of Dec 30 (revision 2025-X, in
+   ''' force Jan 1, 2026). The Colorado rates, guide and form are those of alteviaCO2401.
+   ''' </summary>
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.pbCO
+      mTaxObjName = "Colorado"
+      mEffectiveDate = ChangeDate("1-1-2026")
+      mImplementationDate = ChangeDate("12-30-2025")
+      ' InitWH reads mDeftSupRate for the table rows, DeftRate and the Flat % default.
+      mDeftSupRate = 0.04
+      mBonusRate = 0.0373
+      mTaxGuideLink = "https://tax.colorado.gov/withholding"
+      mTaxGuideName = "2024 DR 1098"
+      mW4Name = "W-4"
+      mW4Link = "" ' use Tax default
+      ' InitWH runs first, so W/H is employee tax 0, then the occupational tax and FPL.
+      InitWH()
+      InitOtherTaxes()
+   End Sub
+
    Private Shared Sub InitWH()
 
       Dim lTaxDef As alteviaTaxDefinition
@@ -86,10 +107,10 @@ Partial Public NotInheritable Class alteviaCO2409
       lPrompt = New alteviaPrompt
       ' This prompt only appears when Status is "L". It starts at the default supplemental
       ' rate.
-      lPrompt = New alteviaPrompt : lPrompt.Desc = "Flat %" : lPrompt.Type = pbPromptType.Number : lPrompt.ValueType = pbPromptValueType.Double : lPrompt.DeftValue = mDeftSupRate : lPrompt.PromptWhen = pbPromptWhen.WhenDependentsOnPromptParentHasOneOfTheValuesArray : lPrompt.DependentsOnPrompt = lStatusPrompt : lPrompt.DependentsOnValuesArray = New System.Collections.ArrayList(1) : lPrompt.DependentsOnValuesArray.Add("L")
+      lPrompt = New alteviaPrompt : lPrompt.Desc = "Flat %" : lPrompt.Type = pbPromptType.pbSuplemental : lPrompt.ValueType = pbPromptValueType.Double : lPrompt.DeftValue = mDeftSupRate : lPrompt.PromptWhen = pbPromptWhen.WhenDependentsOnPromptParentHasOneOfTheValuesArray : lPrompt.DependentsOnPrompt = lStatusPrompt : lPrompt.DependentsOnValuesArray = New System.Collections.ArrayList(1) : lPrompt.DependentsOnValuesArray.Add("L")
       lEmpTaxDecs.UIPrompts.Add(lPrompt)
 
-      lPrompt = New alteviaPrompt : lPrompt.Desc = "Added W/H" : lPrompt.Type = pbPromptType.Currency : lPrompt.ValueType = pbPromptValueType.Integer : lPrompt.DeftValue = 0
+      lPrompt = New alteviaPrompt : lPrompt.Desc = "Added W/H" : lPrompt.Type = pbPromptType.Currency : lPrompt.ValueType = pbPromptValueType.pbDouble : lPrompt.DeftValue = 0
       lEmpTaxDecs.UIPrompts.Add(lPrompt)
 
    End Sub

@@ -65,6 +65,18 @@ Partial Public NotInheritable Class alteviaDC2401
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        'TaxObjData
+        mTaxObjId = pbTaxObjId.pbDC
+        mTaxObjName = "Dist of Columbia"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2024")
+        mImplementationDate = DateChange.ChangeDate("1-1-2024")
+
+        ' InitWH runs first, so W/H is the first entry in mEmpTaxDecs.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitOtherTaxes()
 
     End Sub
@@ -101,7 +113,7 @@ Partial Public NotInheritable Class alteviaDC2401
         '-Section 401(k) plan
         tTaxDefinition.PreTaxRec.RecognizePlan(pbPreTaxType.Sec125Reg) = True
         tTaxDefinition.PreTaxRec.RecognizePlan(pbPreTaxType.Sec12503b) = True
-        tTaxDefinition.PreTaxRec.RecognizePlan(pbPreTaxType.Sec401k) = True
+        tTaxDefinition.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401k) = True
 
         '*******************************************************************************************
         'use Married rates for the single rates

@@ -96,12 +96,12 @@ Public NotInheritable Class alteviaDE1401
         aTD.ShortName = "Wilmington Tax"
         aTD.LongName = "Wilmington Earned Income Tax"
         aTD.TaxDefinitions = New alteviaTaxDefinitions
-        aTD.TaxType = pbTaxType.Local
+        aTD.TaxType = pbTaxType.pbLocalTax
 
         'add prompts
         aPrompt = New alteviaPrompt
         aPrompt.Desc = aTD.ShortName
-        aPrompt.Type = pbPromptType.Exempt
+        aPrompt.Type = pbPromptType.pbYesNo
         aPrompt.ValueType = pbPromptValueType.Logical
         aPrompt.DeftValue = False
 
@@ -154,7 +154,7 @@ Public NotInheritable Class alteviaDE1401
         'Section 12503b (128 Pre-Tax Parking) Services
         aTaxDef.PreTaxRec.RecognizePlan(pbPreTaxType.Sec12503b) = True
         'Section 401k
-        aTaxDef.PreTaxRec.RecognizePlan(pbPreTaxType.Sec401k) = True
+        aTaxDef.PreTaxRec.RecognizePlan(pbPreTaxType.Plan401k) = True
         'IRC 132(f) Qualified Trans bought by the employer
         aTaxDef.PreTaxRec.RecognizePlan(pbPreTaxType.Sec132) = True
         aTaxDef.TaxTables = New alteviaTaxTables
@@ -211,8 +211,8 @@ Public NotInheritable Class alteviaDE1401
         'Exempt Allow (was Std Allow)
         aPrompt = New alteviaPrompt
         aPrompt.Desc = "Exemptions"
-        aPrompt.Type = pbPromptType.Exempt
-        aPrompt.SubType = pbPromptSubType.Allow
+        aPrompt.Type = pbPromptType.pbAllowance
+        aPrompt.SubType = pbPromptSubType.pbPostTaxQuantity
         aPrompt.ValueType = pbPromptValueType.Allow
         aPrompt.DeftValue = 0
         ' Each exemption is tied to the 110 held in mStdAllow. Changing that constant changes

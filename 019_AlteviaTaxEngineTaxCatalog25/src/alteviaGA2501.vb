@@ -23,6 +23,15 @@ Partial Public NotInheritable Class alteviaGA2501
    Shared Sub New()
       Init()
    End Sub
+   Private Shared Sub Init()
+      mTaxObjId = pbTaxObjId.pbGA
+      mTaxObjName = "Georgia"
+      mEffectiveDate = ChangeDate("1-1-2025")
+      mImplementationDate = ChangeDate("1-1-2025")
+      ' mDeftSupRate, the rate of table N, is left unset: no source in this tree gives it.
+      InitWH()
+      InitOtherTaxes()
+   End Sub
 
    Private Shared Sub InitWH()
       Dim tPickList As alteviaPickList

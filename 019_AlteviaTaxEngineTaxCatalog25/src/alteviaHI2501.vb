@@ -59,6 +59,16 @@ Partial Public NotInheritable Class alteviaHI2501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbInterfaces2.pbTaxObjId.pbHI
+        mTaxObjName = "Hawaii"
+        mEffectiveDate = ChangeDate("1-1-2025")
+        mImplementationDate = ChangeDate("1-1-2025")
+        ' InitWH runs first, so W/H is the first description and TDI the second.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
 
 #Region "Initialize Withholding and Other Taxes"
 

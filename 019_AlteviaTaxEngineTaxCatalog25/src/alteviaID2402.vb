@@ -32,6 +32,18 @@ Partial Public NotInheritable Class alteviaID2402
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbInterfaces2.pbTaxObjId.pbID
+        mTaxObjName = "Idaho"
+        mEffectiveDate = ChangeDate("1-1-2024")
+        mImplementationDate = ChangeDate("1-1-2024")
+        ' 5.695%, the one rate of the W/H tables. InitWH reads it for DeftRate and Flat %.
+        mDeftSupRate = 0.05695
+        mBonusRate = 0.05695
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
 
 #Region "Initialize Withholding and Other Taxes"
 

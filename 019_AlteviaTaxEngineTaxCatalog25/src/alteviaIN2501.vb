@@ -27,6 +27,16 @@ Partial Public NotInheritable Class alteviaIN2501
   Shared Sub New()
     Init()
   End Sub
+  Private Shared Sub Init()
+    mTaxObjId = pbInterfaces2.pbTaxObjId.pbIN
+    mTaxObjName = "Indiana"
+    mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+    mImplementationDate = DateChange.ChangeDate("1-1-2025")
+    ' mDeftSupRate, the rate of table N, is left unset: no source in this tree gives it.
+    ' InitWH runs before InitOtherTaxes: the county tax reads the allowances of employee tax 0.
+    InitWH()
+    InitOtherTaxes()
+  End Sub
 
 #Region " Withholding "
   Private Shared Sub InitWH()
@@ -196,7 +206,7 @@ Partial Public NotInheritable Class alteviaIN2501
       UseOtherPrompt = Prompt
       With Prompt
         .Desc = TheDesc.ShortName
-        .Type = pbInterfaces2.pbPromptType.TextBox
+        .Type = pbInterfaces2.pbPromptType.pbPickLocality
         .ValueType = pbInterfaces2.pbPromptValueType.AlphaNumeric
         ' The default "<Other>" must stay identical to the Name of the zero-rate definition below
         ' and to the value the rate prompt waits for.
@@ -232,7 +242,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheTable = TheDef.TaxTables.Add("")
       TheDef.Name = "<Other>"
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       ' The rate stays 0 here because the rate for "<Other>" comes from the Cnty Tax % prompt.
       TheRate = TheTable.Add(0, 0, 0.0#)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -240,7 +250,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Fort Wayne"
       TheRate = TheTable.Add(0, 0, 0.0125)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -248,7 +258,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Lake"
       TheRate = TheTable.Add(0, 0, 0.015)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -256,7 +266,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Lake (NR)"
       TheRate = TheTable.Add(0, 0, 0.005)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -264,7 +274,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Marion"
       TheRate = TheTable.Add(0, 0, 0.0202)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -272,7 +282,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Vanderburgh"
       TheRate = TheTable.Add(0, 0, 0.0125)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -280,7 +290,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Wayne"
       TheRate = TheTable.Add(0, 0, 0.0125)
       TheDesc.TaxDefinitions.Add(TheDef)
@@ -288,7 +298,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Madison"
       ' The rate is written as a percent over 100, so 2.25% becomes 0.0225 and 1.75% becomes
       ' 0.0175.
@@ -298,7 +308,7 @@ Partial Public NotInheritable Class alteviaIN2501
       TheDef = New TaxObjects.alteviaTaxDefinition
       TheTable = TheDef.TaxTables.Add("")
       TheDef.PreTaxRec = Plan
-      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.Table
+      TheDef.TaxRateType = pbInterfaces2.pbTaxRateType.pbFlatRateTax
       TheDef.Name = "Madison (NR)"
       TheRate = TheTable.Add(0, 0, 1.75 / 100)
       TheDesc.TaxDefinitions.Add(TheDef)

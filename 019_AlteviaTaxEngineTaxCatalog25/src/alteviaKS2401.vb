@@ -63,6 +63,15 @@ Partial Public NotInheritable Class alteviaKS2401
     alteviaKS2401.Init()
   End Sub
 
+  Private Shared Sub Init()
+    mTaxObjId = pbTaxObjId.pbKS
+    mTaxObjName = "Kansas"
+    mEffectiveDate = DateChange.ChangeDate("1-1-2024")
+    mImplementationDate = DateChange.ChangeDate("1-1-2024")
+    InitWH()
+    InitOtherTaxes()
+  End Sub
+
 #End Region
 
 #Region "Shared Methods"
@@ -107,7 +116,7 @@ Partial Public NotInheritable Class alteviaKS2401
     wBracket = wTable.Add(0, 0, 0)
     '-------------------------------------------------------
 
-    wTaxDesc = New alteviaTaxDescription(pbExclude.Exempt, "W/H", "")
+    wTaxDesc = New alteviaTaxDescription With {.ExcludeCode = pbExclude.Exempt, .ShortName = "W/H", .LongName = ""}
     mEmpTaxDecs.Add(wTaxDesc)
     wTaxDesc.LongName = "Withholding Tax"
     wTaxDesc.TaxDefinitions = New alteviaTaxDefinitions

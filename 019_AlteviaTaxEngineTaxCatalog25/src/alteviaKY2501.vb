@@ -37,6 +37,17 @@ Partial Public NotInheritable Class alteviaKY2501
         Init()
     End Sub
 
+    Private Shared Sub Init()
+        mTaxObjId = pbTaxObjId.pbKY
+        mTaxObjName = "Kentucky"
+        mEffectiveDate = DateChange.ChangeDate("1-1-2025")
+        mImplementationDate = DateChange.ChangeDate("1-1-2025")
+        ' mDeftSupRate, the rate of table N, is left unset: no source in this tree gives it.
+        ' InitWH runs first, so W/H is employee tax 0, then the county and city license fees.
+        InitWH()
+        InitOtherTaxes()
+    End Sub
+
     Private Shared Sub InitWH()
         Dim xDef As New alteviaTaxDefinition()
         xDef.TaxRateType = 2
