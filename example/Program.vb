@@ -12,6 +12,8 @@ Module Program
             Console.WriteLine("  PERIOD: " & String.Join(", ", [Enum].GetNames(GetType(pbPeriodWorked))))
             Return 2
         End If
+        ' A US payroll: amounts and descriptions in dollars.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Dim payDate As Date = Date.Parse(args(3), Globalization.CultureInfo.InvariantCulture)
         Dim describe As Boolean = Array.IndexOf(args, "--describe") >= 0
         Dim engine As New TaxWrapper(payDate.Year, 0, True)
@@ -30,6 +32,9 @@ Module Program
         engine.Calculate()
 
         Console.WriteLine("Catalog revision: " & engine.TaxCatalogRevision & If(engine.IsDemo, " (demo)", ""))
+        For Each year As List(Of ICatalogRevision) In engine.AllCatalogRevisions
+            Console.WriteLine("  revisions: " & String.Join(", ", year.Select(Function(r) r.RevisionCode)))
+        Next
         Console.WriteLine("Gross earnings: {0:N2}", engine.Earnings.TotalEarnings)
         PrintTaxes(engine.FedTaxObj, describe)
         PrintTaxes(engine.StateTaxObj, describe)

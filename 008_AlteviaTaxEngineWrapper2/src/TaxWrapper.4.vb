@@ -2297,13 +2297,13 @@ Partial Public Class TaxWrapper
 
   Public Property NYCMaritalStatus() As String
     Get
-      Return CStr(StLocalTaxes.Item(1).PromptValues(1)).ToString
+      Return CStr(StLocalTaxes.Item(2).PromptValues(1)).ToString
     End Get
     Set(ByVal Value As String)
       Try
         ' Unlike the other marital status setters, this is not upper-cased, and failures are
         ' swallowed.
-        StLocalTaxes.Item(1).PromptValues(1) = Value
+        StLocalTaxes.Item(2).PromptValues(1) = Value
       Catch ex As Exception
       End Try
     End Set
@@ -2311,10 +2311,10 @@ Partial Public Class TaxWrapper
 
   Public Property NYCDependents As Int32
     Get
-      Return StLocalTaxes.Item(1).PromptValues(2)
+      Return StLocalTaxes.Item(2).PromptValues(2)
     End Get
     Set(Value As Int32)
-      StLocalTaxes.Item(1).PromptValues(2) = Value
+      StLocalTaxes.Item(2).PromptValues(2) = Value
     End Set
   End Property
 

@@ -1664,6 +1664,7 @@ Public Enum pbTaxType
   IncomeWithholding = pbWhTax
   IT = pbWhTax
   LOC = pbLocalTax
+  Local = pbLocalTax
   Local_LocalIncomeTax = pbLocalTax
   Local_SupplementalTaxOnWithholding = pbOtherEntityTax
   Local_Withholding = pbWhTax

@@ -28,7 +28,9 @@ Partial Public NotInheritable Class alteviaGA2501
       mTaxObjName = "Georgia"
       mEffectiveDate = ChangeDate("1-1-2025")
       mImplementationDate = ChangeDate("1-1-2025")
-      ' mDeftSupRate, the rate of table N, is left unset: no source in this tree gives it.
+      ' The state's 2025 flat rate, which is also the rate of table N.
+      mDeftSupRate = 0.0539
+      mBonusRate = mDeftSupRate
       InitWH()
       InitOtherTaxes()
    End Sub

@@ -32,7 +32,9 @@ Partial Public NotInheritable Class alteviaIN2501
     mTaxObjName = "Indiana"
     mEffectiveDate = DateChange.ChangeDate("1-1-2025")
     mImplementationDate = DateChange.ChangeDate("1-1-2025")
-    ' mDeftSupRate, the rate of table N, is left unset: no source in this tree gives it.
+    ' The state's 2025 flat rate, which is also the rate of table N.
+    mDeftSupRate = 0.03
+    mBonusRate = mDeftSupRate
     ' InitWH runs before InitOtherTaxes: the county tax reads the allowances of employee tax 0.
     InitWH()
     InitOtherTaxes()

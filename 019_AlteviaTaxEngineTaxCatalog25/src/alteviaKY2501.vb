@@ -42,7 +42,9 @@ Partial Public NotInheritable Class alteviaKY2501
         mTaxObjName = "Kentucky"
         mEffectiveDate = DateChange.ChangeDate("1-1-2025")
         mImplementationDate = DateChange.ChangeDate("1-1-2025")
-        ' mDeftSupRate, the rate of table N, is left unset: no source in this tree gives it.
+        ' The state's 2025 flat rate, which is also the rate of table N.
+        mDeftSupRate = 0.04
+        mBonusRate = mDeftSupRate
         ' InitWH runs first, so W/H is employee tax 0, then the county and city license fees.
         InitWH()
         InitOtherTaxes()
