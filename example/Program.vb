@@ -1,3 +1,4 @@
+Imports Altevia.PayBreezeII.UserDataClasses
 Imports Altevia.TaxEngine.pbInterfaces2
 Imports Altevia.TaxEngine.Wrapper2
 
@@ -8,7 +9,7 @@ Imports Altevia.TaxEngine.Wrapper2
 Module Program
     Function Main(ByVal args() As String) As Integer
         If args.Length < 6 Then
-            Console.WriteLine("usage: Example STATE PERIOD AMOUNT DATE FEDSTATUS STATESTATUS [NETPAY] [--describe]")
+            Console.WriteLine("usage: Example STATE PERIOD AMOUNT DATE FEDSTATUS STATESTATUS [NETPAY] [--describe] [--type EARNINGSTYPE]")
             Console.WriteLine("  PERIOD: " & String.Join(", ", [Enum].GetNames(GetType(pbPeriodWorked))))
             Return 2
         End If
@@ -16,6 +17,7 @@ Module Program
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Dim payDate As Date = Date.Parse(args(3), Globalization.CultureInfo.InvariantCulture)
         Dim describe As Boolean = Array.IndexOf(args, "--describe") >= 0
+        Dim typeAt As Integer = Array.IndexOf(args, "--type")
         Dim engine As New TaxWrapper(payDate.Year, 0, True)
         AddHandler engine.ErrorOccured, Sub(code) Console.WriteLine("Error: " & engine.GetErrorDesc(code).Trim)
 
@@ -24,8 +26,13 @@ Module Program
         engine.PayPeriodMgr.Period = CType([Enum].Parse(GetType(pbPeriodWorked), args(1), True), pbPeriodWorked)
         engine.FedMaritalStatus = args(4)
         If engine.StHasWHTax Then engine.StMaritalStatus = args(5)
-        engine.Earnings.Add(Double.Parse(args(2), Globalization.CultureInfo.InvariantCulture))
-        If args.Length > 6 AndAlso args(6) <> "--describe" Then
+        Dim pay As IEarningsLine = engine.Earnings.Add(Double.Parse(args(2), Globalization.CultureInfo.InvariantCulture))
+        If typeAt > 0 Then
+            ' The earnings type's flags (exclusions, flat rates, imputed) go onto the line.
+            Dim types As EarningsTypes = New UserData().EarningsTypes
+            types.MapDataRowToEarnings(types.GetRow(args(typeAt + 1)), pay)
+        End If
+        If args.Length > 6 AndAlso Not args(6).StartsWith("--") Then
             engine.NetPay = Double.Parse(args(6), Globalization.CultureInfo.InvariantCulture)
         End If
         engine.DescribeCalc = describe
