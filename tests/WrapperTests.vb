@@ -118,6 +118,13 @@ Public Class WrapperTests
         w.Earnings.ZeroAll()
         w.Calculate()
         Assert.Equal(0.0, w.FedWH)
+        Dim extra As IEarningsLine = w.Earnings.Add(300)
+        w.Earnings.ClearLine(w.Earnings.EarningLines.Item(0))
+        w.Earnings.RemoveLine(extra)
+        w.Calculate()
+        Assert.Equal(2, w.Earnings.EarningLines.Count)
+        Assert.False(w.Earnings.EarningLines.Item(0).IsImputed)
+        Assert.Equal(0.0, w.Earnings.TotalEarnings)
     End Sub
 
     <Fact>
@@ -229,12 +236,16 @@ Public Class WrapperTests
     <Fact>
     Public Sub DescribesTheCalculation()
         Dim w As TaxWrapper = Engine("CA", 1000)
+        w.PreTaxPlans.AddPlan("401(k)", 0, 60, pbPreTaxType.Plan401k)
+        w.PreTaxPlans.AddPlan("Catch-up", 0, 40, pbPreTaxType.Plan401kCatchUp)
         w.DescribeCalc = True
         w.Calculate()
+        Assert.Contains(w.FedTaxObj.EmployeeTaxes(0).CalcDesc, Function(l) l.Contains("(401(k) Plan)"))
+        Assert.Contains(w.FedTaxObj.EmployeeTaxes(0).CalcDesc, Function(l) l.Contains("(Plan401kCatchUp)"))
         Assert.Contains(w.FedTaxObj.EmployeeTaxes(0).CalcDesc, Function(l) l.Contains("annualized is"))
         Assert.Contains(w.StateTaxObj.EmployeeTaxes(0).CalcDesc, Function(l) l.Contains("Standard Exemption"))
         Assert.StartsWith("Total Earnings is:", w.NetPayDesc(0))
-        Assert.Equal(80.8, w.FedWH)
+        Assert.Equal(68.8, w.FedWH)
     End Sub
 
     <Fact>
