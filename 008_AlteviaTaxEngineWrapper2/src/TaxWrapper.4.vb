@@ -668,7 +668,8 @@ Partial Public Class TaxWrapper
 
     If Not mStateTaxObj Is Nothing Then
 
-			' The state object gets the current earnings and DescribeCalc before each calculation.
+			' The state object gets the current earnings, DescribeCalc and the federal object, whose
+			' taxes some states read, before each calculation.
 			mStateTaxObj.EarningsWrapper = mEarningsWrapper
       mStateTaxObj.DescribeCalc = mDescribeCalc
       CType(mStateTaxObj, alteviaTaxObject).FedTaxObj = CType(mFedTaxObj, alteviaTaxObject)
