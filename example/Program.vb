@@ -18,7 +18,13 @@ Module Program
         Dim payDate As Date = Date.Parse(args(3), Globalization.CultureInfo.InvariantCulture)
         Dim describe As Boolean = Array.IndexOf(args, "--describe") >= 0
         Dim typeAt As Integer = Array.IndexOf(args, "--type")
-        Dim engine As New TaxWrapper(payDate.Year, 0, True)
+        Dim engine As TaxWrapper
+        Try
+            engine = New TaxWrapper(payDate.Year, 0, True)
+        Catch ex As Exception
+            Console.WriteLine("Error: " & ex.Message)
+            Return 1
+        End Try
         AddHandler engine.ErrorOccured, Sub(code) Console.WriteLine("Error: " & engine.GetErrorDesc(code).Trim)
 
         engine.EffectiveDate = payDate
