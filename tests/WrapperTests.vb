@@ -292,4 +292,36 @@ Public Class WrapperTests
         Assert.True(w.CkRate(-1))
         Assert.False(w.CkRate(1.5))
     End Sub
+
+    ''' <summary>
+    ''' Describing the calculation only logs it: each case gives the same employee taxes described and
+    ''' plain (a bracketed local tax, allowances below zero, a credit above the tax, an exemption
+    ''' above the earnings, Oregon's 50,000 test on annual wages).
+    ''' </summary>
+    <Theory>
+    <InlineData("MD", pbPeriodWorked.BiWeekly, 3456.78)>
+    <InlineData("OR", pbPeriodWorked.Monthly, 150)>
+    <InlineData("UT", pbPeriodWorked.Monthly, 300)>
+    <InlineData("CT", pbPeriodWorked.Weekly, 150)>
+    <InlineData("OR", pbPeriodWorked.BiWeekly, 2345.67)>
+    Public Sub DescribingDoesNotChangeTheTaxes(ByVal state As String, ByVal period As pbPeriodWorked, ByVal amount As Double)
+        Dim w As New TaxWrapper(2025, 0, True)
+        w.EffectiveDate = #8/1/2025#
+        w.SelectState(state)
+        w.PayPeriodMgr.Period = period
+        w.Earnings.Add(amount)
+        If state = "MD" Then w.StLocTax1SelectDefinition("Allegany")
+        If state = "CT" Then w.StAddedWH = 5
+        If amount = 2345.67 Then
+            w.StAllow1 = 3
+            w.PreTaxPlans.AddPlan("Medical", 0, 50, pbPreTaxType.Plan125)
+        End If
+        Dim taxes = Function() Enumerable.Range(0, w.StateTaxObj.EmployeeTaxes.Count).Select(Function(i) w.StateTaxObj.EmployeeTaxes(i).Tax).ToArray
+        w.DescribeCalc = True
+        w.Calculate()
+        Dim described() As Double = taxes()
+        w.DescribeCalc = False
+        w.Calculate()
+        Assert.Equal(taxes(), described)
+    End Sub
 End Class

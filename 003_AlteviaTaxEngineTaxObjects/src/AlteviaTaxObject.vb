@@ -776,9 +776,6 @@ Imports System.Runtime.InteropServices
                         aValue = CDbl(TheTax.PromptValues(idx))
                         aRate = CDbl(aPrompt.AssocValue)
                         .TaxableEarnings -= (aValue * aRate)
-
-                        ' The allowances cannot reduce earnings below zero
-                        If .TaxableEarnings < 0 Then .TaxableEarnings = 0
                         If aValue <> 0 Then
                             LogEntry = String.Format("{0:C} reduced by {1:N0}({2}={3:N0}) is {4:C}", saveEarnings, aValue, aPrompt.Desc, aRate, .TaxableEarnings)
                             .CalcDesc.Add(LogEntry)
@@ -792,6 +789,8 @@ Imports System.Runtime.InteropServices
                 End Select
                 idx += 1
             End While
+            ' The allowances cannot reduce earnings below zero
+            If .TaxableEarnings < 0 Then .TaxableEarnings = 0
             ' Earnings are rounded to cents after allowances so the logged figures add up.
             .TaxableEarnings = System.Math.Round(.TaxableEarnings, 2, MidpointRounding.AwayFromZero)
 
@@ -1592,9 +1591,9 @@ Imports System.Runtime.InteropServices
                     Return Tax
                 Case pbTaxRateType.pbBracketTax
                     ' The earnings are annualized and logged before the bracket lookup.
-                    FitTax = Annualize(TheTax.TaxableEarnings)
+                    FitTax = Annualize(Earnings)
                     If mPayPeriodMgr.AnnualizationFactor <> 1 Then
-                        LogEntry = String.Format("{0:C} annualized is {1:C}", TheTax.TaxableEarnings, FitTax)
+                        LogEntry = String.Format("{0:C} annualized is {1:C}", Earnings, FitTax)
                         .CalcDesc.Add(LogEntry)
                     End If
                     TaxBrac = TT.TaxBracket(FitTax)

@@ -810,6 +810,7 @@ Public Class alteviaCT2501
 
                     OldValue = .TaxableEarnings
                     .TaxableEarnings -= Exemption
+                    .TaxableEarnings = Math.Max(CDbl(0), CDbl(.TaxableEarnings))
                     If Exemption = 0 Then
                         Msg = String.Format("Table A Exemption for status '{0}' is $0.00", CodePair.Code)
                     Else

@@ -619,7 +619,7 @@ Partial Public NotInheritable Class alteviaOR2501
                 MyBase.TaxCalcDesc(TheTax)
             End If
 
-            If .TaxableEarnings > 50000 Then
+            If Annualize(GetTaxableEarnings(TheTax, .SelectedDefinition, False)) > 50000 Then
                 Return
             End If
             If .TaxableEarnings <= 0.0 Then

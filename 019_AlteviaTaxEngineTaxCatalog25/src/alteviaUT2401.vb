@@ -247,6 +247,7 @@ Public NotInheritable Class alteviaUT2401
       If CreditWithReduction > 0 Then
         OriginalTax = .Tax
         .Tax -= CreditWithReduction
+        If .Tax < 0 Then .Tax = 0
         S = String.Format("Tax of {0:C} reduced by credit of {1:C} is {2:C}", OriginalTax, CreditWithReduction, .Tax)
 
         .CalcDesc.Add(S)
