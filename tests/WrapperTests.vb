@@ -317,6 +317,8 @@ Public Class WrapperTests
             w.PreTaxPlans.AddPlan("Medical", 0, 50, pbPreTaxType.Plan125)
         End If
         Dim taxes = Function() Enumerable.Range(0, w.StateTaxObj.EmployeeTaxes.Count).Select(Function(i) w.StateTaxObj.EmployeeTaxes(i).Tax).ToArray
+        ' Described first: a plain run before it leaves the taxable earnings on each tax, which
+        ' would hide a described routine that reads them instead of working them out.
         w.DescribeCalc = True
         w.Calculate()
         Dim described() As Double = taxes()
