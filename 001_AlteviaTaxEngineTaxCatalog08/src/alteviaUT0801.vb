@@ -84,11 +84,11 @@ Public NotInheritable Class alteviaUT0801
 		
 		mBracket = mTaxTable.Add(29400, 1176, 0.04)
 		
-		mBracket = mTaxTable.Add(22000, 660, 0.02)
+		mBracket = mTaxTable.Add(22000, 660, 0.03)
         
-		mBracket = mTaxTable.Add(16400, 328, 0.01)
+		mBracket = mTaxTable.Add(16400, 328, 0.02)
 		
-		mBracket = mTaxTable.Add(13200, 132, 0)        
+		mBracket = mTaxTable.Add(13200, 132, 0.01)        
 		
 		mBracket = mTaxTable.Add(0, 0, 0)
 
