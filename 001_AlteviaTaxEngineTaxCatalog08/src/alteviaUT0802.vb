@@ -286,6 +286,7 @@ Public NotInheritable Class alteviaUT0802
 			If OrigCredit > 0 Then
 				PreReduction = .Tax
 				.Tax -= OrigCredit
+				If .Tax < 0 Then .Tax = 0
 				ItemDesc = String.Format("Tax of {0:C} reduced by credit of {1:C} is {2:C}", _
 										 PreReduction, OrigCredit, .Tax)
 				.CalcDesc.Add(ItemDesc)
