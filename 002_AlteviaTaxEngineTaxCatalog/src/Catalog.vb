@@ -82,7 +82,6 @@ Public Class Catalog
       Dim msg As String = String.Format("Catalog for the year {0} was not found.", TheYear)
       Throw New Exception(msg)
     End If
-    mCatalogYear = TheYear
     Dim BaseName As String = "TaxCatalog" & String.Format("{0:00}", TheYear Mod 100)
     Dim SelectorName As String = "Selector" & String.Format("{0:00}", TheYear Mod 100)
     Dim AssemblyName As String = System.Reflection.Assembly.GetExecutingAssembly.Location
@@ -97,6 +96,7 @@ Public Class Catalog
     ' region arguments from this class.
     Dim ITaxObject As Object = Activator.CreateInstance(typ2)
     mCatalog = CType(ITaxObject, Altevia.TaxEngine.pbInterfaces2.ITaxObjSelecter)
+    mCatalogYear = TheYear
     Return mCatalog
   End Function
 
@@ -157,12 +157,12 @@ Public Class Catalog
       ' it stays empty and is rebuilt on each call.
       Static AllElements As New List(Of List(Of Altevia.TaxEngine.pbInterfaces2.ICatalogRevision))
       If AllElements.Count > 0 Then Return AllElements
+      Dim Loaded As New List(Of List(Of Altevia.TaxEngine.pbInterfaces2.ICatalogRevision))
       For Each i As Integer In mCatalogYears
         Dim BaseName As String = "TaxCatalog" & String.Format("{0:00}", i Mod 100)
         Dim SelectorName As String = "Selector" & String.Format("{0:00}", i Mod 100)
-        ' Unlike the other loaders, this one looks in the executable's folder, not this assembly's
-        ' folder.
-        Dim AssemblyName As String = System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)
+        ' Like the other loaders, this one looks in this assembly's folder.
+        Dim AssemblyName As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
         AssemblyName &= "\" & BaseName & ".dll"
         Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AssemblyName)
         Dim FullName As String = "Altevia.TaxEngine." & BaseName & "." & SelectorName
@@ -174,8 +174,9 @@ Public Class Catalog
         Dim actlg As Altevia.TaxEngine.pbInterfaces2.ITaxObjSelecter = CType(ITaxObject, Altevia.TaxEngine.pbInterfaces2.ITaxObjSelecter)
         Dim elmnts As New List(Of Altevia.TaxEngine.pbInterfaces2.ICatalogRevision)
         elmnts.AddRange(actlg.CatalogRevisions)
-        AllElements.Add(elmnts)
+        Loaded.Add(elmnts)
       Next
+      AllElements.AddRange(Loaded)
       Return AllElements
     End Get
   End Property
