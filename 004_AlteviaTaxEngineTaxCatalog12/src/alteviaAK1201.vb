@@ -100,6 +100,8 @@ Public NotInheritable Class alteviaAK1201
     MyBase.mDeftSupRate = mDeftSupRate
     MyBase.mBonusRate = mBonusRate
     MyBase.mBonusRateTip = mBonusRateTip
+    MyBase.mTaxGuideLink = mTaxGuideLink
+    MyBase.mTaxGuideName = mTaxGuideName
     InitEmpTaxes()
     InitEmperTaxes()
   End Sub

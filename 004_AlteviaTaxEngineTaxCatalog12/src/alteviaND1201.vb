@@ -172,6 +172,8 @@ Public NotInheritable Class alteviaND1201
         MyBase.mDeftSupRate = mDeftSupRate
         MyBase.mBonusRate = mBonusRate
         MyBase.mBonusRateTip = mBonusRateTip
+        MyBase.mTaxGuideLink = mTaxGuideLink
+        MyBase.mTaxGuideName = mTaxGuideName
 
         InitEmpTaxes() 'Must be called after all employee taxes have been defined
         InitEmperTaxes() 'Must be called after all employer taxes have been defined

@@ -363,6 +363,8 @@ Public Class alteviaCT1101
     MyBase.mDeftSupRate = mDeftSupRate
     MyBase.mBonusRate = mBonusRate
     MyBase.mBonusRateTip = mBonusRateTip
+    MyBase.mTaxGuideLink = mTaxGuideLink
+    MyBase.mTaxGuideName = mTaxGuideName
 
     Call InitEmpTaxes()
     Call InitEmperTaxes()
