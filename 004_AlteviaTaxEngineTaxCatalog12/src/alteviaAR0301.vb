@@ -195,7 +195,7 @@ Protected Overrides Sub OtherPostTaxAdjustment(ByVal TheTax As alteviaTax)
 
     ' Option Compare Text makes these string cases case-insensitive; any value other than 1 or 2
     ' leaves Tax unchanged.
-    Select Case CStr(.PromptValues(2))
+    Select Case CStr(.PromptValues(3))
       Case "0" 'NONE
       
       Case "1" 'To One-thirds
@@ -214,7 +214,7 @@ Protected Overrides Sub OtherPostTaxAdjustmentDesc(ByVal TheTax As alteviaTax)
 Dim CalcDesc As String = ""
   With TheTax
 
-    Select Case CStr(.PromptValues(2))
+    Select Case CStr(.PromptValues(3))
       Case "0" 'NONE
       ' No reduction means no description line.
       Exit Sub
