@@ -332,7 +332,7 @@ Public NotInheritable Class alteviaIN1101
             Dim Rate As Double = .SelectedDefinition.DeftRate
 
             .Tax = Math.Round(AEICr * Rate, 2, MidpointRounding.AwayFromZero)
-            S = String.Format("Credit: {0:F}% of Federal AEIC of {1:C} is {2:C}", Rate, AEICr, .Tax) : .CalcDesc.Add(S)
+            S = String.Format("Credit: {0:F}% of Federal AEIC of {1:C} is {2:C}", Rate * 100, AEICr, .Tax) : .CalcDesc.Add(S)
 
         End With
     End Sub
