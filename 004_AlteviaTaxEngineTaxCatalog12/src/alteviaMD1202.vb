@@ -763,6 +763,7 @@ Public NotInheritable Class alteviaMD1202
 
       If .SelectedDefinition Is Nothing Then
         Desc = "No selectyed definition; Tax is $0.00"
+        .CalcDesc.Add(Desc)
         .Tax = 0
         Exit Sub
       End If
