@@ -215,6 +215,9 @@ Public NotInheritable Class alteviaME1201
                 Else
                     mAmtBelowExemptionMsg = "Tax below ME low income exclusion of $40.00; tax may be $0.00"
                 End If
+            Else
+                mAmtBelowExemption = False
+                mAmtBelowExemptionMsg = ""
             End If
         End With
 
