@@ -426,7 +426,7 @@ Public NotInheritable Class alteviaMO1101
 
 		If NumDependents > 0 Then
 			Allowance += (NumDependents * mStdAllow)
-			CalcDesc += " and remaining {0}(Dependents={1:N0}) for a total of {2:C}"
+			CalcDesc += " and remaining Dependents={0:N0} at {1:C} each for a total of {2:C}"
 			CalcDesc = String.Format(CalcDesc, NumDependents, mStdAllow, Allowance)
 			Tax.CalcDesc.Add(CalcDesc)
 		Else

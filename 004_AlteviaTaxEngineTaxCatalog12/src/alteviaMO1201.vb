@@ -509,7 +509,7 @@ Public NotInheritable Class alteviaMO1201 : Inherits alteviaTaxObject
                 AmtAt += dc * mStdAllow
                 ' The placeholders are filled just below with the remaining count, the
                 ' per-dependent amount and the total.
-                desc += " and remaining {0}(Dependents={1:N0}) for a total of {2:C}"
+                desc += " and remaining Dependents={0:N0} at {1:C} each for a total of {2:C}"
                 desc = String.Format(desc, dc, mStdAllow, AmtAt)
                 .CalcDesc.Add(desc)
             Else
