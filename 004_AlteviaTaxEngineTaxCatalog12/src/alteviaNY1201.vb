@@ -576,8 +576,8 @@ Public NotInheritable Class alteviaNY1201
                   desc = String.Format("{0:C} plus added W/H of {1:C} is {2:C}", _
                                                 taxableearnings, .AddedTax, .Tax)
                   .CalcDesc.Add(desc)
-                  Exit Sub
                 End If
+                Exit Sub
               Case "NYC(R)"
                 Call NycRDesc(TheTax, MyStatus)
             End Select

@@ -621,8 +621,8 @@ Public NotInheritable Class alteviaNY2501
                   .Tax += .AddedTax
                   taxdesc = String.Format("{0:C} plus added W/H of {1:C} is {2:C}", grossTax, .AddedTax, .Tax)
                   .CalcDesc.Add(taxdesc)
-                  Return
                 End If
+                Return
               Case "NYC(R)" : NycRDesc(TheTax, cs)
             End Select
 
