@@ -243,6 +243,7 @@ With TheTax
             If lTotalCredit > 0 Then
                 lOrgTax = .Tax
                 .Tax -= lTotalCredit       ' (Yes this SHOULD always be pos)
+                If .Tax < 0 Then .Tax = 0
                 lTmpString = String.Format("Tax of {0:C} reduced by credit of {1:C} is {2:C}", lOrgTax, lTotalCredit, .Tax)
                 .CalcDesc.Add(lTmpString)
             End If
