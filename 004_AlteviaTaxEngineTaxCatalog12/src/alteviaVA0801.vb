@@ -112,7 +112,7 @@ Public NotInheritable Class alteviaVA0801
            lPrompt = New alteviaPrompt
            lPrompt.Desc = "Blind/65"
            lPrompt.Type = pbPromptType.CustomField
-           lPrompt.SubType = pbPromptSubType.CustomField1
+           lPrompt.SubType = pbPromptSubType.CustomField2
            lPrompt.ValueType = pbPromptValueType.CInt
            ' Each Blind/65 count is valued at 800, separate from the 930 per exemption.
            lPrompt.AssocValue = mBlindAllow
