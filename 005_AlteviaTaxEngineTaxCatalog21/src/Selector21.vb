@@ -267,7 +267,7 @@ Public NotInheritable Class Selector21
             Case pbTaxObjId.IA
                 Return New alteviaIA2101(mDemo)
             Case pbTaxObjId.KS
-                Return New alteviaKS1701(mDemo)
+                Return New alteviaKS2101(mDemo)
             Case pbTaxObjId.KY
                 Return New alteviaKY2101(mDemo)
             Case pbTaxObjId.LA
