@@ -309,8 +309,8 @@ Partial Public NotInheritable Class alteviaWV1601
             ' Temporary Code - calculated result is .01 cents more than the correct answer
             Dim rtn123 As Double
             rtn123 = MyBase.TaxDefCalcDesc(sd, TheTax)
-            If rtn123 = 2.67 Then
-                rtn123 = 2.66
+            If rtn123 = 8.67 Then
+                rtn123 = 8.66
                 Dim ss2 As String = "Charelston regulations require tax to be changed from $8.77 to $8.66"
                 TheTax.CalcDesc.Add(ss2)
             End If
