@@ -266,7 +266,7 @@ Public NotInheritable Class Selector09
                 If ImpDate >= DateChange.ChangeDate("5-1-2009") Then Return New alteviaCA0902(mDemo) Else Return New alteviaCA0901(mDemo)
             ' CT, HI and ND always use the newest table by effective date. Before their
             ' implementation cutover, this path returns the previous table.
-            Case pbTaxObjId.CT : If ImpDate >= DateChange.ChangeDate("11-1-2009") Then Return New alteviaCT0902(mDemo) Else Return New alteviaCT0901(mDemo)
+            Case pbTaxObjId.CT : If ImpDate >= DateChange.ChangeDate("10-15-2009") Then Return New alteviaCT0902(mDemo) Else Return New alteviaCT0901(mDemo)
             Case pbTaxObjId.NY : If ImpDate >= DateChange.ChangeDate("5-1-2009") Then Return New alteviaNY0901(mDemo) Else Return New alteviaNY0601(mDemo)
             Case pbTaxObjId.NJ : If ImpDate >= DateChange.ChangeDate("10-1-2009") Then Return New alteviaNJ0902(mDemo) Else Return New alteviaNJ0901(mDemo)
             Case pbTaxObjId.WI : If ImpDate >= DateChange.ChangeDate("10-1-2009") Then Return New alteviaWI0901(mDemo) Else Return New alteviaWI0301(mDemo)
