@@ -202,9 +202,9 @@ Public NotInheritable Class Selector22
             Case pbTaxObjId.Federal
                 Return New alteviaFed2201(mDemo)
             Case pbTaxObjId.Alabama
-                ' Dates before Apr 1 of the catalog year give alteviaAL2101. Apr 1 and later give
-                ' alteviaAL2201.
-                If EffDate < New Date(mCatalogYear, 4, 1) Then
+                ' Dates before May 1 of the catalog year give alteviaAL2101. May 1 and later give
+                ' alteviaAL2201, the effective date of revision "2022-D".
+                If EffDate < New Date(mCatalogYear, 5, 1) Then
                     Return New alteviaAL2101(mDemo)
                 Else
                     Return New alteviaAL2201(mDemo)
