@@ -234,10 +234,9 @@ Friend Class alteviaEarnings
         End Get
         Set(ByVal value As Double)
             If Index < 11 Then
-                mParent(Index) += value
-            Else
-                mExcludedAmts(Index) = value
+                mParent(Index) += value - mExcludedAmts(Index)
             End If
+            mExcludedAmts(Index) = value
         End Set
     End Property
 
@@ -311,7 +310,12 @@ Friend Class alteviaEarnings
         CType(El, alteviaEarningsLine).Clear()
         ' The index is read before the line is removed, because IndexOf could not find it
         ' afterwards.
-        If Me.mLines.IndexOf(CType(El, alteviaEarningsLine)) = mGrossUpLine Then mGrossUpLine = -1
+        Dim RemIdx As Integer = Me.mLines.IndexOf(CType(El, alteviaEarningsLine))
+        If RemIdx = mGrossUpLine Then
+            mGrossUpLine = -1
+        ElseIf RemIdx >= 0 AndAlso RemIdx < mGrossUpLine Then
+            mGrossUpLine -= 1
+        End If
         Me.mLines.Lines.Remove(CType(El, alteviaEarningsLine))
     End Sub
 
@@ -533,6 +537,8 @@ Friend Class alteviaEarnings
         ' until replaced.
         Dim rVal As alteviaEarnings = CType(Me.MemberwiseClone, alteviaEarnings)
         rVal.mLines = CType(mLines.Clone, alteviaEarningsLines)
+        rVal.mExcludedAmts = CType(mExcludedAmts.Clone, Double())
+        rVal.mStatePreTaxPlansAllocated = CType(mStatePreTaxPlansAllocated.Clone, Double())
         rVal.mFedFlatRateLines = New List(Of alteviaEarningsLine)
         rVal.mStateFlatRateLines = New List(Of alteviaEarningsLine)
         ' Flat-rate lists are rebuilt by position so they point at the clone's own lines. This
