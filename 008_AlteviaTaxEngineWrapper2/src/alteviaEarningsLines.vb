@@ -246,7 +246,7 @@ Friend Class alteviaEarningsLines
     End Property
 
     Friend Function BaseRef() As KeyedCollection(Of String, alteviaEarningsLine)
-        Return Dictionary
+        Return Me
     End Function
 
     Function Count() As Integer Implements pbInterfaces2.IEarningsLines.Count   'This is for inetface IEarningsLines, not overriding base class KeyedCollection
