@@ -459,6 +459,7 @@ Partial Friend Class alteviaEarningsWrapper
 
         If ObjId = 0 Then
             TotalFlatTax = Nothing
+            Dim SavedAlloc As Double() = CType(mFedPreTaxPlansAllocated.Clone, Double())
             I = 0
             For Each EL In mEarnings.mFedFlatRateLines
                 S = ""
@@ -479,9 +480,11 @@ Partial Friend Class alteviaEarningsWrapper
                 S = String.Format("Total Flat Rate Tax is {0:C}", TotalFlatTax)
                 Desc.Add(S)
             End If
+            mFedPreTaxPlansAllocated = SavedAlloc
             Return mFedFlatRateTax
         Else
             TotalFlatTax = 0
+            Dim SavedStateAlloc As Double() = CType(mEarnings.mStatePreTaxPlansAllocated.Clone, Double())
             I = 0
             For Each EL In mEarnings.mStateFlatRateLines
                 S = ""
@@ -501,6 +504,7 @@ Partial Friend Class alteviaEarningsWrapper
                 S = String.Format("Total Flat Rate Tax is {0:C}", TotalFlatTax)
                 Desc.Add(S)
             End If
+            mEarnings.mStatePreTaxPlansAllocated = SavedStateAlloc
             Return mEarnings.StateFlatRateTax
         End If
     End Function
