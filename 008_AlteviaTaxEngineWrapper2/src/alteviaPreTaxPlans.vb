@@ -23,6 +23,7 @@ Friend Class alteviaPreTaxPlans
     Friend Function AddPlan(ByVal Desc As String, ByVal Rate As Double, ByVal FixedAmt As Double, ByVal PlanType As pbPreTaxType) As IPreTaxPlan
         Dim oPlan As New alteviaPreTaxPlan(Me, PlanType)
         oPlan.Description = Desc
+        mPlans.Add(oPlan)
 
         If FixedAmt <> 0 Then
             ' Fixed amounts are kept to cents, with halves rounded away from zero, for example
@@ -32,8 +33,6 @@ Friend Class alteviaPreTaxPlans
         End If
 
         If Rate <> 0 Then oPlan.Rate = Rate
-
-        mPlans.Add(oPlan)
 
         Return oPlan
     End Function
