@@ -281,7 +281,7 @@ Public NotInheritable Class Selector17
   ''' </summary>
   Overrides Function SelectByImplementationDate(ByVal ObjId As pbTaxObjId, ByVal ImpDate As Date) As ITaxObject
     Select Case ObjId
-      Case pbTaxObjId.pbObjCO : If ImpDate < New Date(mCatalogYear, 1, 4) Then Return New alteviaCO1502(mDemo) Else Return New alteviaCO1501(mDemo)
+      Case pbTaxObjId.pbObjCO : If ImpDate < New Date(mCatalogYear, 1, 3) Then Return New alteviaCO1502(mDemo) Else Return New alteviaCO1701(mDemo)
       ' The cutoff matches the implementation date of revision 2017-C.6, which is 11 Jul rather
       ' than its 1 Jul effective date.
       Case pbTaxObjId.pbObjNY : If ImpDate < New Date(mCatalogYear, 7, 11) Then Return New alteviaNY1701(mDemo) Else Return New alteviaNY1702(mDemo)
