@@ -479,7 +479,7 @@ Public NotInheritable Class alteviaOR0801
                 .CalcDesc.Add(TaxDesc)
             End If
 
-            FederalTax = Annualize(ProrateCredit)
+            FederalTax = Annualize(FederalTax * EarningRate)
 
             ' Example: an annualized figure of 6000 is cut to 5600.
             If FederalTax > mFedMaxCredit Then

@@ -336,7 +336,7 @@ Public NotInheritable Class alteviaIA0601
                 .CalcDesc.Add(theDesc)
             End If
              
-            TheMoney = Annualize(ProrateAmt)
+            TheMoney = Math.Round(Annualize(FedWH) * ProrateFactor, 2, MidpointRounding.AwayFromZero)
             theDesc = String.Format("Federal witholding of {0:C} annualized is {1:C}", ProrateAmt, TheMoney)
             .CalcDesc.Add(theDesc)
 

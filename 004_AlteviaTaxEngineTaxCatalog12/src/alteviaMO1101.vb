@@ -302,15 +302,14 @@ Public NotInheritable Class alteviaMO1101
 		' No worksheet lines are written when there is no federal withholding.
 		If FedWH = 0 Then Exit Sub
 		If FedWH < 0 Then FedWH = -1 * FedWH
-		' The amount is rounded to cents before annualizing, so the worksheet shows the figure
-		' used.
+		' The amount is rounded to cents for the worksheet only.
 		FedWHHalf = System.Math.Round(FedWH * ratio, 2, MidpointRounding.AwayFromZero)
 		If ratio <> 1 Then
 			CalcDesc = String.Format("Prorated ({0:F}%) of Federal W/H of {1:C} is {2:C}", ratio * 100, FedWH, FedWHHalf)
 			Tax.CalcDesc.Add(CalcDesc)
 		End If
 
-		FedWH = Annualize(FedWHHalf)
+		FedWH = Annualize(FedWH * ratio)
 
 		CodeDesc = Tax.TaxDescription.UIPrompts.Item(Tax.TaxDescription.MaritalIndex).PickList.Item(Tax.SelectedStatus)
 

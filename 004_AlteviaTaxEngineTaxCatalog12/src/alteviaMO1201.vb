@@ -393,8 +393,7 @@ Public NotInheritable Class alteviaMO1201 : Inherits alteviaTaxObject
             If fed = 0.0 Then Exit Sub
 
             If fed < 0 Then fed = -1.0 * fed
-            ' Rounded to cents, halves away from zero, before annualizing, so the text shows the
-            ' cent amount.
+            ' Rounded to cents, halves away from zero, for the text only.
             fedOrg = Math.Round(fed * perc, 2, MidpointRounding.AwayFromZero)
 
             ' The proration line only appears when some earnings fall outside Missouri.
@@ -403,7 +402,7 @@ Public NotInheritable Class alteviaMO1201 : Inherits alteviaTaxObject
                 desc = String.Format("Prorated ({0:F}%) of Federal W/H of {1:C} is {2:C}", perc * 100.0, fed, fedOrg)
                 .CalcDesc.Add(desc)
             End If
-            fed = Annualize(fedOrg)
+            fed = Annualize(fed * perc)
 
             Dim mPr As alteviaCodeDescPair = .TaxDescription.UIPrompts.Item(.TaxDescription.MaritalIndex).PickList.Item(.SelectedStatus)
             Dim MaxCredit As Double = 0.0

@@ -602,15 +602,14 @@ Public NotInheritable Class alteviaOR1201
             ' left as they are.
             If FedTax = 0 Then Exit Sub
             If FedTax < 0 Then FedTax = -FedTax
-            ' The prorated amount is rounded to cents before annualizing, so the figures in the
-            ' text add up.
+            ' The prorated amount is rounded to cents for the text only.
             Dim BaseFedTax As Double = Math.Round(FedTax * FedProration, 2, MidpointRounding.AwayFromZero)
             If FedProration <> 1 Then
                 Desc = String.Format("Prorated ({0:F}%) of Federal W/H of {1:C} is {2:C}", FedProration * 100, FedTax, BaseFedTax)
                 .CalcDesc.Add(Desc)
             End If
             ' The annual amount is what the annual limit below is compared against.
-            FedTax = Annualize(BaseFedTax)   'Annualize - will ensure that the bracket selected is correct (when the mFedCalcTBForEachPayPeriod is false)
+            FedTax = Annualize(FedTax * FedProration)   'Annualize - will ensure that the bracket selected is correct (when the mFedCalcTBForEachPayPeriod is false)
             Select Case StatusPair.Code
                 Case "S"
                     Select Case .TaxableEarnings

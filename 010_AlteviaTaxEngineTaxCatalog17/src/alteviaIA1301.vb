@@ -334,7 +334,7 @@ Public NotInheritable Class alteviaIA1301
 
             ''These TGs determined that bc Fed W/H is calc'd on Annual earnings, so should state's, then do so
             ''regradless of how FED is calc'd.
-            Dim StddWH As Double = Annualize(StateWH)
+            Dim StddWH As Double = Math.Round(Annualize(FedWH) * StateEarningsPercOfTotal, 2, MidpointRounding.AwayFromZero)
 
             HoldDesc = String.Format("Federal witholding of {0:C} annualized is {1:C}", StateWH, StddWH)
             .CalcDesc.Add(HoldDesc)
