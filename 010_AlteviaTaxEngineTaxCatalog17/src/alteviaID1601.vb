@@ -77,7 +77,7 @@ Public NotInheritable Class alteviaID1601
         ' as 23. Earnings of 20000 give 556 + 6845 x 0.074 = 1062.53.
         With TheTable
             TheBracket = .Add(13155, 556, 0.074)
-            TheBracket = .Add(9550, 298, 0.071)
+            TheBracket = .Add(9520, 298, 0.071)
             TheBracket = .Add(8066, 209, 0.061)
             TheBracket = .Add(6612, 135, 0.051)
             TheBracket = .Add(5158, 75, 0.041)
