@@ -37,8 +37,8 @@ Public NotInheritable Class alteviaID1701
         mTaxObjId = pbInterfaces2.pbTaxObjId.W_H_ID  'Should be forced from DB lkup
         mTaxObjName = "Idaho"
 
-        mEffectiveDate = ChangeDate("1-1-2016")
-        mImplementationDate = ChangeDate("1-1-2016")
+        mEffectiveDate = ChangeDate("1-1-2017")
+        mImplementationDate = ChangeDate("1-1-2017")
 
         mDeftSupRate = 0.06  'Maybe, not sure
         mBonusRate = 0.06
