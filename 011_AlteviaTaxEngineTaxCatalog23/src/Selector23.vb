@@ -318,8 +318,8 @@ Public NotInheritable Class Selector23
           Return New alteviaND2302(mDemo)
         End If
       Case pbInterfaces2.pbTaxObjId.WestVirginia
-        ' Dates up to and including 4/5/2023 get WV1601, and 4/6/2023 onward gets WV2301.
-        If ImpDate < New Date(mCatalogYear, 4, 6) Then
+        ' Dates up to and including 4/4/2023 get WV1601, and 4/5/2023 onward gets WV2301.
+        If ImpDate < New Date(mCatalogYear, 4, 5) Then
           Return New alteviaWV1601(mDemo)
         Else
           Return New alteviaWV2301(mDemo)
