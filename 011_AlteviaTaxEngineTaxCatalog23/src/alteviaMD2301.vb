@@ -373,7 +373,7 @@ Public NotInheritable Class alteviaMD2301
         TT = SD.TaxTables.Add("E")
         BT = TT.Add(0.0, 0.0, 0.0306)
         TT = SD.TaxTables.Add("B")
-        BT = TT.Add(0.0, 0.0, 0.031)
+        BT = TT.Add(0.0, 0.0, 0.0306)
         TD.TaxDefinitions.Add(SD)
 
         'Howard County (3.2% Local Rate)
@@ -812,7 +812,7 @@ Public NotInheritable Class alteviaMD2301
                 End Select
             End If
 
-            If .OverRideRate <> 0.0275 Then
+            If .SelectedDefinition.Name = "Frederick" AndAlso .OverRideRate <> 0.0275 Then
                 Msg = String.Format("Based on income and filling status changing county rate from {0:F}% to {1:F}.", 2.75, .OverRideRate * 100)
                 .CalcDesc.Add(Msg)
             End If
