@@ -29,6 +29,7 @@ Public Class Deductions
             mDedTable.ReadXml(DataStream)
          Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            mIsReadOnly = True
          Finally
             DataStream.Close()
          End Try
@@ -91,9 +92,10 @@ Public Class Deductions
 
    Public Sub Remove(Desc As String)
       '--- Locate this description
-      mDedTable.Rows.RemoveAt(mDedList.IndexOfKey(Desc.ToUpper))
+      Dim Indx As Integer = mDedList.IndexOfKey(Desc.ToUpper)
+      mDedTable.Rows.Remove(mDedList.Values(Indx))
       mDedList.Remove(Desc.ToUpper)
-      mDedAutoComplete.Remove(Desc)
+      mDedAutoComplete.RemoveAt(Indx)
    End Sub
 
 
