@@ -60,6 +60,7 @@ Public Class EarningsTypes
             ' starts empty.
             write = New FileStream(ThePath, FileMode.Open, FileAccess.Read)
         Catch ex As Exception
+            mIsReadOnly = True
             MessageBox.Show(ex.ToString)
             'cannot open the file  do msg 
         End Try
@@ -67,6 +68,7 @@ Public Class EarningsTypes
         Try
             mEarnTable.ReadXml(write)
         Catch ex As Exception
+            mIsReadOnly = True
             MessageBox.Show(ex.ToString)
         Finally
             If write IsNot Nothing Then write.Close()
@@ -201,13 +203,12 @@ Public Class EarningsTypes
     ''' <param name="Desc">Earning Type Description (dr.Item(0))</param>
     ''' <remarks></remarks>
     Public Sub Remove(ByVal Desc As String)
-        ' Assumes the table, list and autocomplete share one order. A description not in the
-        ' list gives -1, and RemoveAt throws.
+        ' Assumes the list and autocomplete share one order. A description not in the
+        ' list gives -1, and the lookup throws.
         Dim Idx As Integer = mEarningsList.IndexOfKey(Desc.ToUpper)
-        mEarnTable.Rows.RemoveAt(Idx)
-        ' Removes by exact string, so Desc must match the stored description's case for the
-        ' autocomplete entry to go.
-        mEarnAutoComplete.Remove(Desc)
+        mEarnTable.Rows.Remove(mEarningsList.Values(Idx))
+        ' Removes by position, so the case of Desc does not matter for the autocomplete entry.
+        mEarnAutoComplete.RemoveAt(Idx)
         mEarningsList.RemoveAt(Idx)
     End Sub
     ''' <summary>
@@ -267,17 +268,17 @@ Public Class EarningsTypes
                 'Tell the user to clean up properly.
                 Return mEarnTable.NewRow
             End If
-        ElseIf mEarningsList.ContainsKey(Desc) Then
+        ElseIf mEarningsList.ContainsKey(Desc.ToUpper) Then
             'get from list of existing type
-            Return mEarningsList.Values(mEarningsList.IndexOfKey(Desc))
+            Return mEarningsList.Values(mEarningsList.IndexOfKey(Desc.ToUpper))
         Else
             ' Unlike GetRow, this row is attached at once at its sorted position before it is
             ' returned.
             Dim Dr As EarnTypesDataTableRow = mEarnTable.NewRow
             Dr.Description = Desc
-            mEarningsList.Add(Desc, Dr)
+            mEarningsList.Add(Desc.ToUpper, Dr)
             'get array location from the SortedList because the internal datatables rows collection is unsorted
-            Dim Idx As Integer = mEarningsList.IndexOfKey(Desc)
+            Dim Idx As Integer = mEarningsList.IndexOfKey(Desc.ToUpper)
             Try
                 mEarnTable.Rows.InsertAt(Dr, Idx)
             Catch ex As Exception
