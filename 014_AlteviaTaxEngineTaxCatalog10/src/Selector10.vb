@@ -313,7 +313,7 @@ Imports Altevia.TaxEngine.TaxObjects
                 End If
 
             Case pbTaxObjId.OR
-                If ImpDate >= DateChange.ChangeDate("03-01-2010") Then
+                If ImpDate >= DateChange.ChangeDate("04-01-2010") Then
                     Return New alteviaOR1001(mDemo)
                 Else
                     Return New alteviaOR0901(mDemo)
