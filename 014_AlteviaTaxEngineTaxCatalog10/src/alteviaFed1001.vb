@@ -425,7 +425,7 @@ Implements IFedTaxObj
             ' Cleared first so repeated runs don't pile up lines.
             .CalcDesc.Clear() 'clear the array list
             'marital status?
-            If CStr(.PromptValues(0)) = "N" Then .Tax = 0 : Exit Sub
+            If CStr(.PromptValues(0)) = "N" AndAlso Not .Locked Then .Tax = 0 : Exit Sub
             Desc = String.Format("{0}: {1}", mTaxObjName, .TaxDescription.LongName)
             .CalcDesc.Add(Desc)
             If .Locked Then
@@ -434,17 +434,19 @@ Implements IFedTaxObj
                 Exit Sub
             End If
             'which max wage
-            Dim CodeDescPair As alteviaCodeDescPair = .TaxDescription.UIPrompts.Item(mEmpTaxes(0).TaxDescription.MaritalIndex).PickList.Item(mEmpTaxes(0).SelectedStatus)
+            Dim CodeDescPair As alteviaCodeDescPair = mEmpTaxes(0).TaxDescription.UIPrompts.Item(mEmpTaxes(0).TaxDescription.MaritalIndex).PickList.Item(mEmpTaxes(0).SelectedStatus)
             If CodeDescPair.Code = "M" Then
                 MaxWage = mAEICMaxWageM
             Else
                 MaxWage = mAEICMaxWageS
             End If
             Desc = String.Format("AEIC Maximum wage base is {0:C}", MaxWage)
+            .CalcDesc.Add(Desc)
 
             'if the ytd earnings >= MaxWage then reduce to zero it out
             If .YearToDateEarnings >= MaxWage Then
                 Desc = String.Format("YTD earnings of {0:C} exceed max wage base, Credit is $0.00", .YearToDateEarnings)
+                .CalcDesc.Add(Desc)
                 .Tax = 0
                 Exit Sub
             End If
@@ -470,6 +472,7 @@ Implements IFedTaxObj
             'if annualized earnings >= max wage then amt is zero
             If Amt >= MaxWage Then
                 Desc = String.Format("Earnings of {0:C} exceed max wage base, Credit is $0.00", Amt)
+                .CalcDesc.Add(Desc)
                 .Tax = 0
                 Exit Sub
             End If
