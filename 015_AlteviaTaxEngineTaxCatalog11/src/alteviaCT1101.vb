@@ -524,7 +524,7 @@ Public Class alteviaCT1101
   ''' <summary>
   ''' Adds Step1 for each Incr, or part of one, that Amt reaches above BaseAmt. Under A, 55000 is
   ''' past 50250 and 52750, so the result is 40. The base stops advancing once it passes
-  ''' AboveBase, which caps A and F at 10 steps (200), B at 11 (352) and C at 10 (400).
+  ''' AboveBase, which caps A and F at 10 steps (200), B at 10 (320) and C at 10 (400).
   ''' </summary>
   Private Function FigurePhaseOut(ByVal Code As String, ByVal Amt As Double) As Double
     Dim BaseAmt As Double, AboveBase As Double, Incr As Double, Step1 As Double
@@ -538,7 +538,7 @@ Public Class alteviaCT1101
       Case "B"
         BaseAmt = 78500
         AboveBase = 114500
-        Incr = 3500
+        Incr = 4000
         Step1 = 32
 
       Case "C"
@@ -594,8 +594,8 @@ Public Class alteviaCT1101
         Step1 = 150
     End Select
 
-    ' Amounts below BaseAmt + Incr return 0. An amount exactly at BaseAmt + Incr gives one step.
-    If Amt < BaseAmt + Incr Then Return 0.0
+    ' Amounts at or below BaseAmt return 0. An amount exactly at BaseAmt + Incr gives one step.
+    If Amt <= BaseAmt Then Return 0.0
 
     Dim over As Double
     Dim whole As Double
@@ -698,7 +698,7 @@ Public Class alteviaCT1101
             Case "B" : Exemption = FigureExemption("B", .TaxableEarnings, 19, 56000)
             Case "C" : Exemption = FigureExemption("C", .TaxableEarnings, 24, 71000)
             Case "D" : Exemption = 0.0 'Not applicable
-            Case "F" : Exemption = FigureExemption("F", .TaxableEarnings, 14, 40000)
+            Case "F" : Exemption = FigureExemption("F", .TaxableEarnings, 13, 38000)
           End Select
 
 
@@ -710,6 +710,7 @@ Public Class alteviaCT1101
           ' description line.
           TaxableEarnings = .TaxableEarnings 'Used in the description
           .TaxableEarnings -= Exemption 'This will be the adjusted gross
+          .TaxableEarnings = System.Math.Max(0.0, .TaxableEarnings)
           If Exemption = 0 Then
             desc = $"Table A Exemption for status '{prPair.Code}' is $0.00"
           Else
