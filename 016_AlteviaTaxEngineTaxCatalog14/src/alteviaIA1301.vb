@@ -315,10 +315,11 @@ Public NotInheritable Class alteviaIA1301
 			If wfact <> 1.0 Then
 				' "{0:F}" prints two decimals, so a wfact of 0.8 shows as "80.00%".
 				desc = String.Format("Prorated ({0:F}%) of Federal W/H of {1:C} is {2:C}", wfact * 100.0, fedtax, proratedtax)
+				.CalcDesc.Add(desc)
 			End If
 			
 			
-			annualfedtax = Annualize(proratedtax)
+			annualfedtax = Round(Annualize(fedtax) * wfact, 2, MidpointRounding.AwayFromZero)
 
 			desc = String.Format("Federal witholding of {0:C} annualized is {1:C}", proratedtax, annualfedtax)
 			.CalcDesc.Add(desc)
