@@ -157,9 +157,9 @@ Public NotInheritable Class Selector20
             Case pbTaxObjId.Arizona
                 Return New alteviaAZ1501(mDemo)
             Case pbTaxObjId.Arkansas
-                ' Decided by the machine's current date, not EffDate. Before 1 Mar 2020 it gives
+                ' Decided by EffDate. Before 1 Mar 2020 it gives
                 ' AR1502, from that day AR2001. March 1 is the 2020-B.5 effective date.
-                If Now.Date < New Date(mCatalogYear,3,1) Then Return New alteviaAR1502(mDemo) Else Return New alteviaAR2001(mDemo)
+                If EffDate.Date < New Date(mCatalogYear,3,1) Then Return New alteviaAR1502(mDemo) Else Return New alteviaAR2001(mDemo)
             Case pbTaxObjId.California
                 Return New alteviaCA2001(mDemo)
             Case pbTaxObjId.Colorado
@@ -177,9 +177,9 @@ Public NotInheritable Class Selector20
             Case pbTaxObjId.Hawaii
                 Return New alteviaHI2001(mDemo)
             Case pbTaxObjId.Idaho
-                ' Also decided by today's date. Before 1 Oct 2020 it gives ID1901, from then
+                ' Also decided by EffDate. Before 1 Oct 2020 it gives ID1901, from then
                 ' ID2001.
-                If Now.Date < New Date(mCatalogYear, 10, 1) Then Return New alteviaID1901(mDemo) Else Return New alteviaID2001(mDemo)
+                If EffDate.Date < New Date(mCatalogYear, 10, 1) Then Return New alteviaID1901(mDemo) Else Return New alteviaID2001(mDemo)
             Case pbTaxObjId.Indiana
                 Return New alteviaIN1901(mDemo)
             Case pbTaxObjId.Illinois
@@ -292,7 +292,7 @@ Public NotInheritable Class Selector20
                 ' Dates from May 20 on fall through to NM2001.
                 If Impdate < New Date(mCatalogYear,5,20) Then Return New alteviaNM1801(mDemo)
             Case pbTaxObjId.Idaho
-                ' Idaho always gets ID2001 here whatever the date, unlike the date-of-today rule
+                ' Idaho always gets ID2001 here whatever the date, unlike the effectivity-date rule
                 ' in SelectByEffectivityDate.
                 Return New alteviaID2001(mDemo)
             Case pbTaxObjId.NewYork
