@@ -163,7 +163,7 @@ Dim iPickPair As alteviaCodeDescPair
       ' Taken as entered, with no conversion.
       .OverRideRate = .PromptValues(2) 'user value, using simple text box
     Else
-      .OverRideRate = Convert.ToDouble(tAlw)
+      .OverRideRate = Convert.ToDouble(tAlw, System.Globalization.CultureInfo.InvariantCulture)
     End If
 
     MyBase.CalcEmployeeWHTax(TheTax)

@@ -168,7 +168,7 @@ Public NotInheritable Class alteviaAZ1501
                 .OverRideRate = CDbl(.PromptValues(2))
             Else
                 ' For example, "0.027" gives 0.027, the 2.7% option.
-                .OverRideRate = System.Convert.ToDouble(OverrideRate)
+                .OverRideRate = System.Convert.ToDouble(OverrideRate, System.Globalization.CultureInfo.InvariantCulture)
             End If
             MyBase.CalcEmployeeWHTax(TheTax)
         End With

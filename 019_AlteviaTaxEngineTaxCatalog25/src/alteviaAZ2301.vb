@@ -205,7 +205,7 @@ Partial Public NotInheritable Class alteviaAZ2301
         .OverRideRate = CDbl(.PromptValues(2))
       Else
         ' List codes are decimal rates, so converting the code gives the rate directly.
-        .OverRideRate = Convert.ToDouble(lpStr)
+        .OverRideRate = Convert.ToDouble(lpStr, System.Globalization.CultureInfo.InvariantCulture)
       End If
       MyBase.CalcEmployeeWHTax(TheTax)
     End With
