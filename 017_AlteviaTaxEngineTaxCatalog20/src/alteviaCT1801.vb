@@ -605,29 +605,30 @@ Public Class alteviaCT1801
 
                     Select Case lcd.Code
                         Case "A"
-                            ExemptionAmt = FigureExemption("A", .TaxableEarnings, 12, 35000)
+                            ExemptionAmt = FigureExemption("A", Math.Round(.TaxableEarnings, 0), 12, 35000)
                         Case "B"
-                            ExemptionAmt = FigureExemption("B", .TaxableEarnings, 19, 56000)
+                            ExemptionAmt = FigureExemption("B", Math.Round(.TaxableEarnings, 0), 19, 56000)
                         Case "C"
-                            ExemptionAmt = FigureExemption("C", .TaxableEarnings, 24, 71000)
+                            ExemptionAmt = FigureExemption("C", Math.Round(.TaxableEarnings, 0), 24, 71000)
                         Case "D"
                             ExemptionAmt = 0 'No exemption for higher income marrieds
                         Case "F"
-                            ExemptionAmt = FigureExemption("F", .TaxableEarnings, 15, 43000)
+                            ExemptionAmt = FigureExemption("F", Math.Round(.TaxableEarnings, 0), 15, 43000)
                     End Select
 
                     '  Calculate Table B - Credit Rate
-                    CreditRate = GetCreditRate(lcd.Code, .TaxableEarnings)
+                    CreditRate = GetCreditRate(lcd.Code, Math.Round(.TaxableEarnings, 0))
 
                     '  Calculate Table C - 3% Phase Out
-                    PhaseOut = FigurePhaseOut(lcd.Code, .TaxableEarnings)
+                    PhaseOut = FigurePhaseOut(lcd.Code, Math.Round(.TaxableEarnings, 0))
 
                     '  Calculate Table D - Recapture
-                    Recapture = FigureRecapture(lcd.Code, .TaxableEarnings)
+                    Recapture = FigureRecapture(lcd.Code, Math.Round(.TaxableEarnings, 0))
 
                     ' Holds the pre-exemption amount for the message below.
                     WorkAmt = .TaxableEarnings
                     .TaxableEarnings -= ExemptionAmt
+                    .TaxableEarnings = Math.Max(0, .TaxableEarnings)
 
                     If ExemptionAmt = 0 Then 'Could be for any marital status
                         DescMsg = $"Table A Exemption for status '{lcd.Code}' is $0.00"
