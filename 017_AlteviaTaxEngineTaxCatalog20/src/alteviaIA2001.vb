@@ -299,7 +299,7 @@ Public NotInheritable Class alteviaIA2001
             End If
 
 
-            Dim aFedCredAnnualized As Double = Annualize(aFedTaxCredit)
+            Dim aFedCredAnnualized As Double = Math.Round(Annualize(aFedTax) * aEarnRatio, 2, MidpointRounding.AwayFromZero)
             anOtherPreTaxCreditDesc = String.Format("Federal withholding of {0:C} annualized is {1:C}", aFedTaxCredit, aFedCredAnnualized)
             .CalcDesc.Add(anOtherPreTaxCreditDesc)
 
