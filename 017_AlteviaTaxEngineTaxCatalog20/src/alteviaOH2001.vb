@@ -501,9 +501,10 @@ Partial Public NotInheritable Class alteviaOH2001
       Dim NumOfExemp As Double = mEmpTaxes(0).PromptValues(1)
       ' The allowance is applied once a year per exemption. For example, $500 weekly with a
       ' factor of 52 is $26,000; 2 exemptions remove $1,300, leaving $24,700, which
-      ' de-annualizes to $475. Nothing here floors the result at zero, so a large exemption
-      ' count gives a negative amount.
+      ' de-annualizes to $475. The result is floored at zero, so a large exemption count gives
+      ' no taxable amount.
       TaxablePay -= (NumOfExemp * mStdAllow)
+      If TaxablePay < 0 Then TaxablePay = 0
       TaxablePay = DeAnnualize(TaxablePay)
 
       Return TaxablePay
@@ -533,6 +534,7 @@ Partial Public NotInheritable Class alteviaOH2001
       Dim PromptDesc As String = mEmpTaxes(0).TaxDescription.UIPrompts.Item(1).Desc
       TP2 = TaxablePay
       TaxablePay -= (NumOfExemp * mStdAllow)
+      If TaxablePay < 0 Then TaxablePay = 0
       ' For example: "$26,000.00 reduced by 2(Exemptions=650) is $24,700.00".
       CalcStr = String.Format("{0:C} reduced by {1:N0}({2}={3:N0}) is {4:C}", _
                               TP2, _
