@@ -252,6 +252,7 @@ Partial Public NotInheritable Class alteviaUT1801
             If PostTaxCredit > 0 Then
                 TaxBefore = .Tax
                 .Tax -= PostTaxCredit
+                If .Tax < 0 Then .Tax = 0
                 'Tax of 13,779.61 reduced by credit of 0 is 13,779.61
                 Temp = String.Format("Tax of {0:C} reduced by credit of {1:C} is {2:C}", TaxBefore, PostTaxCredit, .Tax)
                 .CalcDesc.Add(Temp)
