@@ -261,7 +261,7 @@ Partial Public NotInheritable Class alteviaWI1501
             xpct As Double = xt.SelectedDefinition.DeftRate
         xt.Tax = Math.Round(xFedCredit * xpct, 2, MidpointRounding.AwayFromZero)
 
-        xstr = String.Format("Credit: {0:F}% of Federal AEIC of {1:C} is {2:C}", xpct, xFedCredit, xt.Tax)
+        xstr = String.Format("Credit: {0:F}% of Federal AEIC of {1:C} is {2:C}", xpct * 100, xFedCredit, xt.Tax)
 
         xt.CalcDesc.Add(xstr)
 
