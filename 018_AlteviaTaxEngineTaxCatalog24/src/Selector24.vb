@@ -207,18 +207,6 @@ Inherits alteviaSelector
         mCatalogRevisions.Add(rev)
 #End Region
 
-#Region "2024-A.6"
-        rev = New AlteviaCatalogRevision
-        With rev
-            .Note = "Updates MD, OH and WV W/H tables."
-            .ImplementationDate = New Date(mCatalogYear, 1, 1)
-            .EffectiveDate = New Date(mCatalogYear, 1, 1)
-            .ReleaseDate = New Date(mCatalogYear, 4, 4)
-            .RevisionCode = "2024-A.6"
-        End With
-        mCatalogRevisions.Add(rev)
-#End Region
-
 #Region "2024-A.5"
         rev = New AlteviaCatalogRevision
         With rev
@@ -505,9 +493,9 @@ Inherits alteviaSelector
                 End Select
             Case Is = OH
                 Select Case ImpDate
-                    ' The cutoff is inclusive, so July 1 itself still gets OH2401 here.
+                    ' The cutoff is exclusive, so July 1 itself gets OH2402 here.
                     ' SelectByEffectivityDate gives OH2402 for that same date.
-                    Case Is <= New Date(mCatalogYear, 7, 1)
+                    Case Is < New Date(mCatalogYear, 7, 1)
                         Return New alteviaOH2401(mDemo)
                     Case Else
                         Return New alteviaOH2402(mDemo)
