@@ -367,7 +367,7 @@ Partial Public NotInheritable Class alteviaAL2101
         dtd.PreTaxRec = prtx
         dtd.TaxRateType = pbTaxRateType.NonStandard_Flat
         dtd.Name = "Red Bay"
-        tr = tbl.Add(0, 0, 0.05)
+        tr = tbl.Add(0, 0, 0.005)
         td.TaxDefinitions.Add(dtd)
 
         dtd = New alteviaTaxDefinition
@@ -488,7 +488,7 @@ Partial Public NotInheritable Class alteviaAL2101
                 .CalcDesc.Add(s)
             End If
             ' PrevEarnings is reused here to hold the annualized federal credit, not earnings.
-            PrevEarnings = Annualize(Deduction)
+            PrevEarnings = System.Math.Round(Annualize(AnnualizedFedWH) * Ratio, 2, MidpointRounding.AwayFromZero)
             s = String.Format("Federal witholding of {0:C} annualized is {1:C}", Deduction, PrevEarnings)
             .CalcDesc.Add(s)
             '******
@@ -509,7 +509,7 @@ Partial Public NotInheritable Class alteviaAL2101
         Dim bktFactor As Integer
         Dim hiRange, lowRange, bktSize, deductBkt1, deductBktMin, baseBusFactor As Double
         ' These band defaults serve every code but "M1", which narrows the band to 10750 -
-        ' 15500 with 750 steps.
+        ' 15500 with 250 steps.
         lowRange = 23500
         hiRange = 33000
         deductBkt1 = 0
@@ -541,7 +541,7 @@ Partial Public NotInheritable Class alteviaAL2101
                     lowRange = 10750
                     hiRange = 15500
                     baseBusFactor = 88
-                    bktSize = 750
+                    bktSize = 250
                     deductBkt1 = 3750
 
                     deductBktMin = 2000 'Should be 0 but Alabama thought our request to change to 0 was funny.
@@ -571,8 +571,8 @@ Partial Public NotInheritable Class alteviaAL2101
                     bktFactor += 1
                     ' Math.Max keeps the result from dropping under deductBktMin. For "S" at
                     ' 25000: (25000 - 23500) \ 500 = 3, plus 1 is 4, so 2500 - 4 * 25 = 2400.
-                    ' For "M1" at 12000: (12000 - 10750) \ 750 = 1, plus 1 is 2, so 3750 - 2 *
-                    ' 88 = 3574.
+                    ' For "M1" at 12000: (12000 - 10750) \ 250 = 5, plus 1 is 6, so 3750 - 6 *
+                    ' 88 = 3222.
                     deduction = Math.Max(deductBkt1 - bktFactor * baseBusFactor, deductBktMin)
             End Select
         End With
