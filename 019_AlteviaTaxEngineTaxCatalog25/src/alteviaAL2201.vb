@@ -488,7 +488,7 @@ Partial Public NotInheritable Class alteviaAL2201
          .PreTaxRec = PreTaxRec
          .TaxRateType = pbTaxRateType.AddFixPct
          .Name = "Red Bay"
-         LicFeeFixAmtTiers = LicFeeFixAmtTables.Add(0D, 0D, 0.05)
+         LicFeeFixAmtTiers = LicFeeFixAmtTables.Add(0D, 0D, 0.005)
       End With
 
       LicFeeDesc.TaxDefinitions.Add(LocalTaxDefinition)
@@ -660,9 +660,10 @@ Partial Public NotInheritable Class alteviaAL2201
 
          If Factor <> 1D Then
             Msg = String.Format("Prorated ({0:F}%) of Federal W/H of {1:C} is {2:C}", Factor * 100D, FedWHTotal, StdDeduct)
+            .CalcDesc.Add(Msg)
          End If
 
-         ResultA = Annualize(StdDeduct)
+         ResultA = Math.Round(Annualize(FedWHTotal) * Factor, 2, MidpointRounding.AwayFromZero)
 
          Msg = String.Format("Federal witholding of {0:C} annualized is {1:C}", StdDeduct, ResultA)
          .CalcDesc.Add(Msg)
@@ -736,16 +737,16 @@ Partial Public NotInheritable Class alteviaAL2201
                HighLimit = 17500
                DeductReduct = 88
                OverLimit = 250
-               MinDeduct = 4250
-               LowLimit = 2500
+               MinDeduct = 2500
+               LowLimit = 4250
             Case "M2"
                DeductReduct = 175
-               MinDeduct = 8500
-               LowLimit = 5000
+               MinDeduct = 5000
+               LowLimit = 8500
             Case "H"
                DeductReduct = 135
-               MinDeduct = 5200
-               LowLimit = 2500
+               MinDeduct = 2500
+               LowLimit = 5200
          End Select
          '
          ' Figure the exact value of the standard deduction
@@ -786,6 +787,7 @@ Partial Public NotInheritable Class alteviaAL2201
          ' If Exempt, still do allowance, but do not compute withholding
          If Pair.Value = 0 Then
             Msg = String.Format("Status '0'; Personal Exemption is $0.00")
+            .CalcDesc.Add(Msg)
          Else
             ResultA = .TaxableEarnings
             .TaxableEarnings -= Pair.Value
