@@ -793,20 +793,20 @@ Public Class alteviaCT2501
 
                     Select Case CodePair.Code
                         Case "A"
-                            Exemption = FigureExemption("A", .TaxableEarnings, 12, 35000)
+                            Exemption = FigureExemption("A", Math.Round(.TaxableEarnings, 0), 12, 35000)
                         Case "B"
-                            Exemption = FigureExemption("B", .TaxableEarnings, 19, 56000)
+                            Exemption = FigureExemption("B", Math.Round(.TaxableEarnings, 0), 19, 56000)
                         Case "C"
-                            Exemption = FigureExemption("C", .TaxableEarnings, 24, 71000)
+                            Exemption = FigureExemption("C", Math.Round(.TaxableEarnings, 0), 24, 71000)
                         Case "D"
                             Exemption = 0
                         Case "F"
-                            Exemption = FigureExemption("F", .TaxableEarnings, 15, 44000)
+                            Exemption = FigureExemption("F", Math.Round(.TaxableEarnings, 0), 15, 44000)
                     End Select
 
-                    Credit = GetCreditRate(CodePair.Code, .TaxableEarnings)
-                    PhaseOut = FigurePhaseOut(CodePair.Code, .TaxableEarnings)
-                    Recapture = FigureRecapture(CodePair.Code, .TaxableEarnings)
+                    Credit = GetCreditRate(CodePair.Code, Math.Round(.TaxableEarnings, 0))
+                    PhaseOut = FigurePhaseOut(CodePair.Code, Math.Round(.TaxableEarnings, 0))
+                    Recapture = FigureRecapture(CodePair.Code, Math.Round(.TaxableEarnings, 0))
 
                     OldValue = .TaxableEarnings
                     .TaxableEarnings -= Exemption
