@@ -229,7 +229,7 @@ Partial Public NotInheritable Class alteviaKY2501
         Wh.TaxRateType = 3
         Wh.Name = "Campbell"
         pBr = pTbl.Add(35500, 372.75, 0)
-        pBr = pTbl.Add(0, 0, 0.00105)
+        pBr = pTbl.Add(0, 0, 0.0105)
         td.TaxDefinitions.Add(Wh)
 
         Wh = New alteviaTaxDefinition()
@@ -263,7 +263,7 @@ Partial Public NotInheritable Class alteviaKY2501
         Wh.PreTaxRec = Pt
         Wh.TaxRateType = 1
         Wh.Name = "Kenton"
-        pBr = pTbl.Add(147000, 311.26, 0)
+        pBr = pTbl.Add(147000, 1043.26, 0)
         pBr = pTbl.Add(0, 0, 0.007097)
         td.TaxDefinitions.Add(Wh)
 
@@ -518,7 +518,7 @@ Partial Public NotInheritable Class alteviaKY2501
         pTbl = Wh.TaxTables.Add("")
         Wh.Name = "Newport"
         Wh.PreTaxRec = Pt
-        Wh.TaxRateType = 2
+        Wh.TaxRateType = 3
         pBr = pTbl.Add(mFicaMaxWage, Math.Round(4402.5, 2, MidpointRounding.AwayFromZero), 0)
         pBr = pTbl.Add(0, 0, 0.025)
         td.TaxDefinitions.Add(Wh)
