@@ -238,9 +238,9 @@ Public NotInheritable Class alteviaMA2501
         Else
             SsIndex = 1
         End If
-        ' Three consecutive federal items from SsIndex are summed. Abs takes the magnitude
+        ' Two consecutive federal items from SsIndex are summed. Abs takes the magnitude
         ' whatever sign the items carry.
-        FICATax = Math.Abs(T.Item(SsIndex).Tax + T.Item(SsIndex + 1).Tax + T.Item(SsIndex + 2).Tax)
+        FICATax = Math.Abs(T.Item(SsIndex).Tax + T.Item(SsIndex + 1).Tax)
 
         ' Prorated: annualized FICA is capped at 2000 a year, and the credit becomes that cap's
         ' per-period share, e.g. 166.67 with an annualization factor of 12.
@@ -307,12 +307,11 @@ Public NotInheritable Class alteviaMA2501
             'See if our YTD wages puts us over in which case we are not allowed to add back in YTD TAXES
             If T.Item(SsIndex).YearToDateEarnings < MAMaxWg Then
                 Dim MaxRate As Double = CType(mFedTaxObj, pbInterfaces2.IFedTaxObj).FedSSRate + CType(mFedTaxObj, pbInterfaces2.IFedTaxObj).FedMCRate
-                Dim WgPaid As Double = 0
                 Dim MaxToWitholdOn As Double = (MAMaxWg - T.Item(SsIndex).YearToDateEarnings)
                 FICAAllowed = Math.Round(MaxToWitholdOn * MaxRate, 2, MidpointRounding.AwayFromZero)
                 FICAAllowed = Math.Min(FICATax, FICAAllowed)  'Tax can be more than 2 Tax periods worth
                 If FICAAllowed < FICATax Then
-                    Msg = String.Format("FICA credit based on remaining available wages of {0:C} at {1:F}% is {2:C}", WgPaid, MaxRate * 100, FICAAllowed)
+                    Msg = String.Format("FICA credit based on remaining available wages of {0:C} at {1:F}% is {2:C}", MaxToWitholdOn, MaxRate * 100, FICAAllowed)
                 Else
                     FICAAllowed = FICATax
                     If FICAAllowed > 2000 Then
