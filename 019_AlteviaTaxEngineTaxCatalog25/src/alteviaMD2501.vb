@@ -214,7 +214,7 @@ Public NotInheritable Class alteviaMD2501
 
 		DeftTaxDef = New alteviaTaxDefinition()
 		DeftTaxDef.PreTaxRec = DeftPreTaxRec
-		DeftTaxDef.TaxRateType = pbTaxRateType.Numeric
+		DeftTaxDef.TaxRateType = pbTaxRateType.Percent
 
 		DeftTaxDef.Name = "Anne Arundel"
 		TT = DeftTaxDef.TaxTables.Add("E")
