@@ -86,7 +86,7 @@ Public NotInheritable Class alteviaNM2501
         ' Wages under 15000 fall in the zero-rate row. Example: 376 at 31000 = 8000 x 1.5% + 8000
         ' x 3.2%.
         tb = td.TaxTables.Add("M")
-        tb.Add(333000, 14624.0, 0.059)
+        tb.Add(330000, 14624.0, 0.059)
         tb.Add(115000, 4089.0, 0.049)
         tb.Add(101000, 3431.0, 0.047)
         tb.Add(65000, 1739.0, 0.047)
