@@ -58,7 +58,7 @@ Partial Public NotInheritable Class alteviaVT2501
          ' example, 2763.75 = (93975 - 11475) x 0.0335.
          With .TaxTables.Add("M")
             .Add(315475, 18428.25, 0.0875)
-            .Add(210925, 10482.75, 0.076)
+            .Add(210925, 10482.45, 0.076)
             .Add(93975, 2763.75, 0.066)
             .Add(11475, 0, 0.0335)
             .Add(0, 0, 0)
