@@ -288,14 +288,14 @@ Partial Public NotInheritable Class alteviaWV2501
         If sd.Name = "Charelston" Then
             Dim rtval As Double
             rtval = MyBase.TaxDefCalcDesc(sd, TheTax)
-            If (rtval = 2.67) Then
-                rtval = 2.66
+            If (rtval = 8.67) Then
+                rtval = 8.66
                 lcl_desc = "Charelston regulations require tax to be changed from $8.77 to $8.66"
                 TheTax.CalcDesc.Add(lcl_desc)
             End If
             Return rtval
         End If
-        Return MyBase.TaxDefCalc(sd, TheTax)
+        Return MyBase.TaxDefCalcDesc(sd, TheTax)
     End Function
 
 End Class
