@@ -16,6 +16,7 @@ Public Class CatalogTests
         Assert.Equal(New Integer() {2025}, Catalog.AvailableYears)
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() New Catalog(#6/1/2019#))
         Assert.Equal("Catalog for the year 2019 was not found.", ex.Message)
+        Assert.Equal("2025-Y", Catalog.AllCatalogRevisions(0)(0).RevisionCode)
     End Sub
 
     <Fact>
@@ -113,5 +114,10 @@ Public Class CatalogTests
         w.StLocTax3SelectDefinition("Yonkers(R)")
         w.Calculate()
         Assert.Equal(Math.Round(0.1675 * 44.01, 2), w.StLocTax3Tax)
+        w = WrapperTests.Engine("NY", -1000)
+        w.StLocTax3SelectDefinition("Yonkers(R)")
+        w.DescribeCalc = True
+        w.Calculate()
+        Assert.Equal(-Math.Round(0.1675 * 44.01, 2), w.StLocTax3Tax)
     End Sub
 End Class

@@ -184,6 +184,16 @@ Public Class WrapperTests
         w.Calculate()
         Assert.True(w.StLocTax1Locked)
         Assert.Equal(5.0, w.StLocTax1Tax)
+        w = Engine("KY", 1000)
+        w.StLocTax1SelectDefinition("Campbell")
+        w.StLocTax2SelectDefinition("Newport")
+        w.Calculate()
+        Assert.Equal(10.5, w.StLocTax1Tax)
+        Assert.Equal(25.0, w.StLocTax2Tax)
+        w = Engine("AL", 1000)
+        w.StLocTax1SelectDefinition("Red Bay")
+        w.Calculate()
+        Assert.Equal(5.0, w.StLocTax1Tax)
     End Sub
 
     <Fact>
@@ -231,6 +241,9 @@ Public Class WrapperTests
         w.NetPayLocked = False
         Assert.Equal(900.0, w.NetPay, 2)
         Assert.True(w.Earnings.TotalEarnings > 1100)
+        w.Earnings.GrossUpLine = 1
+        w.Earnings.RemoveLine(w.Earnings.EarningLines.Item(0))
+        Assert.Equal(0, w.Earnings.GrossUpLine)
     End Sub
 
     <Fact>
