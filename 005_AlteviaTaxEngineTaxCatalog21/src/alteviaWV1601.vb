@@ -295,10 +295,10 @@ Partial Public NotInheritable Class alteviaWV1601
     Protected Overrides Function TaxDefCalc(ByVal sd As alteviaTaxDefinition, ByVal TheTax As alteviaTax) As Double
         If sd.Name = "Charelston" Then
             ' Temporary Code - calculated result is .01 cents more than the correct answer
-            Dim rtn123 As Double
-            rtn123 = MyBase.TaxDefCalc(sd, TheTax)
-            If rtn123 = 8.67 Then rtn123 = 8.66
-            Return rtn123
+            Dim rtval As Double
+            rtval = MyBase.TaxDefCalc(sd, TheTax)
+            If rtval = 8.67 Then rtval = 8.66
+            Return rtval
             ' End Temporary Code
         Else
             Return MyBase.TaxDefCalc(sd, TheTax)
@@ -307,14 +307,14 @@ Partial Public NotInheritable Class alteviaWV1601
     Protected Overrides Function TaxDefCalcDesc(ByVal sd As alteviaTaxDefinition, ByVal TheTax As alteviaTax) As Double
         If sd.Name = "Charelston" Then
             ' Temporary Code - calculated result is .01 cents more than the correct answer
-            Dim rtn123 As Double
-            rtn123 = MyBase.TaxDefCalcDesc(sd, TheTax)
-            If rtn123 = 8.67 Then
-                rtn123 = 8.66
-                Dim ss2 As String = "Charelston regulations require tax to be changed from $8.77 to $8.66"
-                TheTax.CalcDesc.Add(ss2)
+            Dim rtval As Double
+            rtval = MyBase.TaxDefCalcDesc(sd, TheTax)
+            If rtval = 8.67 Then
+                rtval = 8.66
+                Dim lcl_desc As String = "Charelston regulations require tax to be changed from $8.77 to $8.66"
+                TheTax.CalcDesc.Add(lcl_desc)
             End If
-            Return rtn123
+            Return rtval
             ' End Temporary Code
         Else
             Return MyBase.TaxDefCalcDesc(sd, TheTax)
