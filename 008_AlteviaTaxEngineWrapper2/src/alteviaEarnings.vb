@@ -533,8 +533,8 @@ Friend Class alteviaEarnings
     End Property
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        ' MemberwiseClone is shallow, so mParent and both arrays are shared with the original
-        ' until replaced.
+        ' MemberwiseClone is shallow, so mParent is shared with the original until replaced; the
+        ' two arrays are copied here.
         Dim rVal As alteviaEarnings = CType(Me.MemberwiseClone, alteviaEarnings)
         rVal.mLines = CType(mLines.Clone, alteviaEarningsLines)
         rVal.mExcludedAmts = CType(mExcludedAmts.Clone, Double())
