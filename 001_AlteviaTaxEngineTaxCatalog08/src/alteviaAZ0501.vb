@@ -87,7 +87,7 @@ Public NotInheritable Class alteviaAZ0501
         ' 100. For example, "23" gives 0.23.
         Ps.Add("O", "<Other>", 0, "")
         Ps.Add("0", "0.0%", 0, "0")
-        Ps.Add("1", "10.0%", 0.1, "1")
+        Ps.Add("10", "10.0%", 0.1, "10")
         Ps.Add("19", "19.0%", 0.19, "19")
         Ps.Add("23", "23.0%", 0.23, "23")
         Ps.Add("31", "31.0%", 0.31, "31")
