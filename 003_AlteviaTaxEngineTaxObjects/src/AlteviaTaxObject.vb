@@ -209,7 +209,7 @@ Imports System.Runtime.InteropServices
 
         ' Calculate employer taxes
         For idx = 0 To mEmperTaxes.Count() - 1
-            CalcEmployerTax(mEmpTaxes(idx))
+            CalcEmployerTax(mEmperTaxes(idx))
         Next idx
 
     End Sub
