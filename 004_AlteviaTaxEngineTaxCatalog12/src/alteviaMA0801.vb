@@ -103,7 +103,7 @@ Public NotInheritable Class alteviaMA0801
 
         '  The WitholdingTax for Massachusetts
         With aTaxDef
-            .TaxRateType = pbTaxRateType.FlatPercentOfFIT
+            .TaxRateType = pbTaxRateType.FlatPct
             .Name = "W/H"
             .ReqWholeDollarRound = False
             .DeftRate = mDeftSupRate
