@@ -456,13 +456,13 @@ Public Class alteviaCT1101
           ' recapture amounts.
           .Tax *= (1.0 - factor)
 
-          If BeenHiredBf = True Then
+          ' With no YTD wages the earnings were annualized above, so the tax is de-annualized.
+          If BeenHiredBf = True OrElse YTD_Wages = 0 Then
             .Tax = DeAnnualize(.Tax)
           Else
             .Tax -= YTD_WH
             ' The divisor comes from the Remaining Chks prompt (1 to 26, default 1). If YTD W/H
-            ' exceeds the annual tax, the per-check amount comes out negative. If YTD wages were
-            ' zero, the full annualized tax is still divided by this count.
+            ' exceeds the annual tax, the per-check amount comes out negative.
             .Tax = .Tax / YTD_Taxables
             .Tax = Math.Round(.Tax, 2, MidpointRounding.AwayFromZero)
           End If
@@ -738,8 +738,8 @@ Public Class alteviaCT1101
           .CalcDesc.Add(desc)
           TaxableEarnings = .Tax
 
-          If BeenHiredBf = True Then
-            desc = "New hire; no catch-up calculation needed."
+          If BeenHiredBf = True OrElse YTD_Wages = 0 Then
+            desc = "New hire or no YTD wages; no catch-up calculation needed."
             .CalcDesc.Add(desc)
             .Tax = DeAnnualize(.Tax)
 
