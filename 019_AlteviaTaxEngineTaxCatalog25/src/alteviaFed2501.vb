@@ -584,8 +584,8 @@ Public NotInheritable Class alteviaFed2501
             End If
             Dim maritalCode As alteviaCodeDescPair = .TaxDescription.UIPrompts.Item(.TaxDescription.MaritalIndex).PickList.Item(.SelectedStatus)
             If maritalCode.Code = "N" Then 'status = NR Alien
-                ' This adjustment is made before other income is added. Other income is still
-                ' added for NR-Alien in this path.
+                ' This adjustment is made before other income is added. Other income is
+                ' added for NR-Alien too.
                 TheTax.TaxableEarnings += NRAWageAdjustment
             End If
             For i As Integer = 0 To .TaxDescription.UIPrompts.Count - 1
@@ -608,28 +608,27 @@ Public NotInheritable Class alteviaFed2501
             If maritalCode.Code = "N" Then 'status = NR Alien
                 savedEarnings = .TaxableEarnings
 
-                ' In this path NR-Alien gets only the adjustment; the other-income loop runs only
-                ' for the remaining statuses.
+                ' As in OtherPreTaxCredit, the adjustment comes first and the other-income loop
+                ' below runs for every status.
                 .TaxableEarnings += NRAWageAdjustment
                 msg = String.Format("For NR-Alien: adding {0:C} to adjusted earnings of {1:C} to get total taxable earnings of {2:C}.", NRAWageAdjustment, savedEarnings, .TaxableEarnings)
                 .CalcDesc.Add(msg)
-            Else
-                For i As Integer = 0 To .TaxDescription.UIPrompts.Count - 1
-                    Dim p As alteviaPrompt = .TaxDescription.UIPrompts.Item(i)
-                    If p.Type = pbPromptType.LineItem Then
-                        If p.Desc = "Other Inc(4a)" Then
-                            Dim val As Double = .PromptValues(i)
-                            ' A zero amount leaves earnings unchanged and writes no message.
-                            If val <> 0 Then
-                                savedEarnings = .TaxableEarnings
-                                .TaxableEarnings += val
-                                msg = String.Format("Other Income income of {0:C} added to {1:C} is {2:C}", val, savedEarnings, .TaxableEarnings)
-                                .CalcDesc.Add(msg)
-                            End If
+            End If
+            For i As Integer = 0 To .TaxDescription.UIPrompts.Count - 1
+                Dim p As alteviaPrompt = .TaxDescription.UIPrompts.Item(i)
+                If p.Type = pbPromptType.LineItem Then
+                    If p.Desc = "Other Inc(4a)" Then
+                        Dim val As Double = .PromptValues(i)
+                        ' A zero amount leaves earnings unchanged and writes no message.
+                        If val <> 0 Then
+                            savedEarnings = .TaxableEarnings
+                            .TaxableEarnings += val
+                            msg = String.Format("Other Income income of {0:C} added to {1:C} is {2:C}", val, savedEarnings, .TaxableEarnings)
+                            .CalcDesc.Add(msg)
                         End If
                     End If
-                Next
-            End If
+                End If
+            Next
         End With
 
     End Sub
