@@ -408,8 +408,8 @@ Public Class alteviaCT1101
           .Tax = .TaxableEarnings * .OverRideRate
 
         Case Else
-          ' When prompt 1 is True the annual tax is de-annualized. When it is False the
-          ' remaining-check catch-up below is used.
+          ' When prompt 1 is True the annual tax is de-annualized. When it is False and YTD
+          ' wages are given, the remaining-check catch-up below is used.
           BeenHiredBf = CBool(.PromptValues(1)) 'New hire
           TaxableEarnings = .TaxableEarnings
           .TaxableEarnings = Me.Annualize(.TaxableEarnings)
